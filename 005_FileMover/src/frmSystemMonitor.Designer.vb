@@ -1,0 +1,40 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmSystemMonitor
+    Inherits MellaVik.MideViaForm
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmSystemMonitor))
+        Me.rtb = New System.Windows.Forms.RichTextBox()
+        Me.SuspendLayout()
+        '
+        'rtb
+        '
+        Me.rtb.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.rtb.Location = New System.Drawing.Point(0, 0)
+        Me.rtb.Name = "rtb"
+        Me.rtb.ReadOnly = True
+        Me.rtb.Size = New System.Drawing.Size(334, 185)
+        Me.rtb.TabIndex = 0
+        Me.rtb.Text = ""
+        '
+        'frmSystemMonitor
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(334, 185)
+        Me.Controls.Add(Me.rtb)
+        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
+        Me.Name = "frmSystemMonitor"
+        Me.Text = " SystemMonitor"
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents rtb As System.Windows.Forms.RichTextBox
+End Class
