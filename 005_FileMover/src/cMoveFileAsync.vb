@@ -84,7 +84,8 @@ Public Class cMoveFileAsync
 
 			If lEno = 0 Then
 				m_iCpyTasks -= 1
-				If m_iCpyTasks < 1 Then
+				' After a failed copy the source stays where it is.
+				If m_iCpyTasks < 1 AndAlso m_TaskStatus <> eTaskStatus.TS_Error Then
 					m_TaskStatus = eTaskStatus.TS_Delete
 					m_bStatusChanged = True
 					m_sLastMpfCmd = "cMoveFileAsync.MPFA.DeleteFile(" & m_sSrcPath & ", eno=" & lEno & ")"
@@ -97,8 +98,6 @@ Public Class cMoveFileAsync
 				MellaVik.LogMgr.LogMsg(Me, "Error " & lEno & " in MpfaCopy(" & sFilePathSrc & " -> " & sFilePathDst & ") = " & m_sError, 2)
 				m_TaskStatus = eTaskStatus.TS_Error
 				m_bStatusChanged = True
-				m_sLastMpfCmd = "cMoveFileAsync.MPFA.DeleteFile(" & m_sSrcPath & ", eno=" & lEno & ")"
-				m_oMpfa.DeleteFile(m_sSrcPath, "")
 			End If
 		End If
 	End Sub
@@ -115,7 +114,6 @@ Public Class cMoveFileAsync
 				m_sError = sErrMsg & "@" & m_TaskStatus.ToString & " after " & m_sLastMpfCmd
 				MellaVik.LogMgr.LogMsg(Me, "Error " & lEno & " in MpfaDelete(" & sFilePath & ") = " & m_sError, 2)
 				m_TaskStatus = eTaskStatus.TS_Error
-				m_TaskStatus = eTaskStatus.TS_Ready
 				m_bStatusChanged = True
 			End If
 			' Disposing releases m_oMpfa through the evDispose handler, so no callback of this
