@@ -8,6 +8,8 @@ Module modMain
 		Application.EnableVisualStyles()
 		' The monitor is made first: its window makes this the UI thread that the callbacks come back to.
 		frmSystemMonitor.HoldInstance = False
+		MellaVik.LogMgr.InitLogMgr(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+		MellaVik.LogMgr.SetLogPathes("log", "", "")
 		MellaVik.MideVia_Init("", "0", "de-DE", False, ",", Nothing)
 		AccFileMgr.cMultipointFileX.MPF_Init("", True, 20UI)
 		MellaVik.MideVia_AppIsRunning()

@@ -35,7 +35,7 @@ Public Class cObjectMgr
 End Class
 
 ''' <summary>
-''' The ObjectMgr window: the live objects, refreshed each time it is activated.
+''' The ObjectMgr window: the live objects, refreshed each time it is shown or activated.
 ''' </summary>
 Public Class frmObjectMgr
    Inherits MideViaForm
@@ -48,7 +48,7 @@ Public Class frmObjectMgr
       Controls.Add(lbObjects)
    End Sub
 
-   Private Sub frmObjectMgr_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+   Private Sub frmObjectMgr_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.VisibleChanged
       lbObjects.Items.Clear()
       lbObjects.Items.AddRange(cObjectMgr.LiveObjects())
    End Sub

@@ -49,7 +49,7 @@ Public Class frmTimerMgr
       SyncLock m_loSubscriptions
          m_loSubscriptions.Add(New cSubscription With {.oTarget = oTarget, .eType = eType, .eDependency = eDependency,
                                                        .oContext = SynchronizationContext.Current, .i64NextMs = m_oWatch.ElapsedMilliseconds + IntervalMs(eType)})
-         If m_oClock Is Nothing Then m_oClock = New Timer(AddressOf Clock, Nothing, 0, 1000 \ TRIGGERS_PER_SECOND)
+         If m_oClock Is Nothing Then m_oClock = New Timer(AddressOf Clock, Nothing, 0, CInt(Math.Ceiling(1000 / TRIGGERS_PER_SECOND)))
       End SyncLock
    End Sub
 
