@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports MellaVik
 
-Public Class cRcpClntVimaccBase : Inherits TelveRen.cRcpBase
+Public Class cRcpClntVimaccBase : Inherits cRcpBase
 
   Protected Delegate Sub evGetRcpTimeoutEventHandler(ByRef i64RcpTimeout As Long)
   Protected Event evGetRcpTimeout As evGetRcpTimeoutEventHandler
@@ -323,11 +323,13 @@ Public Class cRcpClntVimaccBase : Inherits TelveRen.cRcpBase
       Select Case ch
         Case ";"c
           If bInValue Then
-            aseKeyValue.Add(sbKey.ToString, sbValue.ToString)
+            If aseKeyValue.ContainsKey(sbKey.ToString) Then strErrors.Append("[" & idx & "]=duplicate param name '" & sbKey.ToString & "', ")
+            aseKeyValue(sbKey.ToString) = sbValue.ToString
             sbKey.Clear() : sbValue.Clear()
             bInValue = False
           Else
             strErrors.Append("[" & idx & "]=';' without previous param value, ")
+            sbKey.Clear()
           End If
         Case "="c
           If bInValue Then
@@ -341,7 +343,10 @@ Public Class cRcpClntVimaccBase : Inherits TelveRen.cRcpBase
         Case Else : addNextChar(ch)
       End Select
     Next
-    If bInValue Then aseKeyValue.Add(sbKey.ToString, sbValue.ToString)
+    If bInValue Then
+      If aseKeyValue.ContainsKey(sbKey.ToString) Then strErrors.Append("[" & s.Length & "]=duplicate param name '" & sbKey.ToString & "', ")
+      aseKeyValue(sbKey.ToString) = sbValue.ToString
+    End If
     If strErrors.Length Then
       sError = strErrors.ToString
       LogMgr.LogMsg("MellaVik", "MideVia_DeEscapingVimaccParams: Invalid escaped chars [<position>]='<character>'(<asciicode>): " & sError.Substring(0, (sError.Length - 2)) & " in string '" & s & "'", LOGLEVEL.ERR02)
