@@ -1,4 +1,4 @@
-Imports System.Reflection
+﻿Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports FileWatcher
 
@@ -161,12 +161,18 @@ Public Class FileWatcherTests
    Public Sub ClosingTheWindow_EndsTheProgram()
       ' The program runs on an X server of its own, so that only its windows are there.
       Using oXvfb As Process = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+         ' Its messages are read away, or a full pipe would stop the server.
+         oXvfb.BeginErrorReadLine()
          Dim sDisplay As String = ":" & oXvfb.StandardOutput.ReadLine()
          Dim oStart As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FileWatcher.exe") & """ """ & NewFile("a.txt", "x") & """") With {.UseShellExecute = False}
          oStart.EnvironmentVariables("DISPLAY") = sDisplay
          Using oProcess As Process = Process.Start(oStart)
             Try
-               Assert.True(UiPump.WaitFor(Function() X11.CloseWindow(sDisplay, "FileWatcher"), 30000))
+               ' The window is looked for five times a second: a tighter loop of connections keeps the program off the server.
+               Assert.True(UiPump.WaitFor(Function()
+                                             Thread.Sleep(200)
+                                             Return X11.CloseWindow(sDisplay, "FileWatcher")
+                                          End Function, 30000))
                Assert.True(oProcess.WaitForExit(10000))
                Assert.Equal(0, oProcess.ExitCode)
             Finally
