@@ -19,7 +19,14 @@ Public Class FileWatcherTests
    End Sub
 
    Public Sub Dispose() Implements IDisposable.Dispose
-      If m_oForm IsNot Nothing Then m_oForm.Dispose()
+      If m_oForm IsNot Nothing Then
+         ' The program ends after its form; here the handlers its start hooked up are taken off again.
+         Dim oLogEvent As EventInfo = GetType(MellaVik.cLogMgr).GetEvent("evWriteLogFile")
+         oLogEvent.RemoveEventHandler(MellaVik.MellaVik.LogMgr, [Delegate].CreateDelegate(oLogEvent.EventHandlerType, m_oForm, "LogHandler"))
+         Dim oTerminateEvent As EventInfo = GetType(MellaVik.MellaVik).GetEvent("evTerminate")
+         oTerminateEvent.RemoveEventHandler(Nothing, [Delegate].CreateDelegate(oTerminateEvent.EventHandlerType, m_oForm, "TerminateHandler"))
+         m_oForm.Dispose()
+      End If
       m_fiCmdLineArgs.SetValue(Nothing, Nothing)
       Directory.Delete(m_sDir, True)
    End Sub

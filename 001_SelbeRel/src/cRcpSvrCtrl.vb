@@ -53,6 +53,10 @@ Public Class cRcpSvrCtrl
 
     End Sub
 
+    ''' <summary>
+    ''' Raise evDisposed first, while the row and reason are still set. Then unhook the base events
+    ''' and dispose every forward job and data connection this client owns.
+    ''' </summary>
     Private Sub cRcpSvrRemoteTcp_evDispose() Handles MyBase.evDispose
         ' Raised before the handlers are detached and the child jobs are disposed, so subscribers
         ' still get the row and the reason; the reason is Nothing when no logout, RCP error or
@@ -82,6 +86,9 @@ Public Class cRcpSvrCtrl
 
     Public Event evDisposed(sender As cRcpSvrCtrl, oRow As DataGridViewRow, sReason As String)
 
+    ''' <summary>
+    ''' Disconnect before disposing so the TCP link is closed first.
+    ''' </summary>
     Public Sub Close()
         Me.TcpDisconnect()
         Me.Dispose()
@@ -102,6 +109,13 @@ Public Class cRcpSvrCtrl
     Private Sub EventhandlerDnsResultRemote(sender As ctlDnsHostName, hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String)
         frmMain.ClientTable.UpdateDnsName(Me.m_oRow, sDnsName)
     End Sub
+
+    Public Overrides Function ToString() As String
+        ' "§" marks an encrypted connection. Two spaces keep unencrypted entries aligned in the
+        ' list box.
+        Dim sEncrypted As String = If(Me.Tcp Is Nothing, "", If(Me.Tcp.IsEncrypted, "§", "  "))
+        Return "CC[" & m_iIdx & "]" & sEncrypted & " from client " & Me.RemoteInfo
+    End Function
 
     Public Function DetailedInfo() As String
         Dim oResult As New StringBuilder
@@ -149,10 +163,16 @@ Public Class cRcpSvrCtrl
         End Get
     End Property
 
+    ''' <summary>
+    ''' Format is machine@dnsname(ipa:port).
+    ''' </summary>
     Public Function RemoteInfo() As String
         Return Me.RemoteMachineName & "@" & Me.TcpInfo.RemoteDnsName & "(" & Me.TcpInfo.RemoteIpa & ":" & Me.TcpInfo.RemotePort & ")"
     End Function
 
+    ''' <summary>
+    ''' "|" means no TCP object, "§" an encrypted connection and an empty string a plain one.
+    ''' </summary>
     Public ReadOnly Property TcpStatusSymbol() As String
         Get
             Dim sResult As String
@@ -191,6 +211,10 @@ Public Class cRcpSvrCtrl
         End Get
     End Property
 
+    ''' <summary>
+    ''' Registers the connection before telling the client about it, so a DNS result or disposal
+    ''' that follows finds the handlers in place.
+    ''' </summary>
     Public Sub AddDataConnection(oDataConnection As cDataConnection, oForwardJob As cForwardJob, sRemoteIP As String, sRemoteHost As String)
         AddHandler oDataConnection.evSrcNetDnsResultRemote, AddressOf Me.EventHandlerSrcNetDnsResultRemote
         AddHandler oDataConnection.evDisposed, AddressOf Me.EventHandlerDataConnectionDisposed
@@ -198,11 +222,11 @@ Public Class cRcpSvrCtrl
 
         ' Handlers are attached and the connection listed before the client is told, so a DNS
         ' result arriving right after still reaches this instance. When chbEnableSendingDnsInfos
-        ' is not Enabled, the DNS name is sent as "[$$$]".
+        ' is not checked, the DNS name is sent as "[$$$]".
         Me.RcpRespond("incoming tcp connection",
                       vbTab & "datalinkid=" & oDataConnection.Index &
                       vbTab & "sourceipa=" & sRemoteIP &
-                      vbTab & "sourcedns=" & If(frmConfig.chbEnableSendingDnsInfos.Enabled, sRemoteHost, "[$$$]") &
+                      vbTab & "sourcedns=" & If(frmConfig.chbEnableSendingDnsInfos.Checked, sRemoteHost, "[$$$]") &
                       vbTab & "servername=" & System.Environment.MachineName &
                       vbTab & "serveripa=" & oForwardJob.ServerIpa &
                       vbTab & oForwardJob.Params.RcpParams(vbTab))
@@ -219,7 +243,7 @@ Public Class cRcpSvrCtrl
                 Me.RcpRespond("newnetinfos",
                               vbTab & "datalinkid=" & oDataConnection.Index &
                               vbTab & "sourceipa=" & sIpa &
-                              vbTab & "sourcedns=" & If(frmConfig.chbEnableSendingDnsInfos.Enabled, sDnsName, "[$$$]") &
+                              vbTab & "sourcedns=" & If(frmConfig.chbEnableSendingDnsInfos.Checked, sDnsName, "[$$$]") &
                               vbTab & "servername=" & System.Environment.MachineName &
                               vbTab & "serveripa=" & oForwardJob.ServerIpa &
                               vbTab & oForwardJob.Params.RcpParams(vbTab))
@@ -241,6 +265,11 @@ Public Class cRcpSvrCtrl
     End Sub
 
 
+    ''' <summary>
+    ''' Called once at login. Missing InstanceUuid or InstanceName falls back to the remote machine
+    ''' name. The client row is created here, and the row is what the DNS updates and evDisposed
+    ''' refer to.
+    ''' </summary>
     Private Sub EventhandlerCheckVersion(ByRef sRemoteVersionInfo As String, ByRef losMyAdditionalVersionInfo As List(Of String))
         Dim oStringList As New cStringList(sRemoteVersionInfo, vbTab, "=")
 
@@ -254,6 +283,7 @@ Public Class cRcpSvrCtrl
         If Len(Me.m_sClientName) = 0 Then
             Me.m_sClientName = Me.RemoteMachineName
         End If
+        cObjectMgr.DisposeObj(oStringList)
 
         ' Appends client name, DNS name and IP to the instance name used in all later log messages
         ' for this connection.
@@ -279,6 +309,10 @@ Public Class cRcpSvrCtrl
         bEncrypted = True
     End Sub
 
+    ''' <summary>
+    ''' bProcessed starts True, and only the Case Else branch resets it. Unknown commands are left
+    ''' to the base class. A command that throws still counts as processed.
+    ''' </summary>
     Private Sub EventhandlerRcpLineReceived(ByRef sLine As String, ByRef sCmd As String, ByRef sId As String, ByRef bProcessed As Boolean)
         Dim oStringList As New cStringList(sLine, vbTab, "=")
 
@@ -338,9 +372,9 @@ Public Class cRcpSvrCtrl
                     End If
 
                 Case "forwardjob"
-                    ' parameters: action=..., clientuuid, "serverport", "destport", "destname", "destip", "servername" ...
+                    ' parameters: action=..., InstanceUuid, "serverport", "destport", "destname", "destip", "servername" ...
                     Dim sAction As String = oStringList.GetValue("action", "")
-                    Dim sClientUuid As String = oStringList.GetValue("clientuuid", "")
+                    Dim sClientUuid As String = oStringList.GetValue("InstanceUuid", "")
                     Dim oForwardJobParams As New cForwardJobParams(oStringList)
                     Dim sIpForwardJobParams As String = " from client '" & Me.m_sClientName & "'@" & Me.RemoteDnsName & "(" & Me.TcpInfo.RemoteIpa & "): forward TCP/IP from " & frmMain.comboIpAddress.Text & "@" & System.Environment.MachineName & ":" & oForwardJobParams.ToString()
                     ' The reply echoes action, client uuid and job parameters so the client can
@@ -418,6 +452,9 @@ Public Class cRcpSvrCtrl
             MideVia_Msg(Me,
                       MideVia_MsgLevel_ProgError, Me.InstanceName, ex.ToString(), "?", Nothing, "Remote endpoint: " & Me.RemoteRcpEndpointDescription & vbCr & sConnIndex & "Received RCP line: " & MideVia_Escaping(sLine))
         End Try
+        ' Runs after the Try block, so the string list is disposed whether or not the command
+        ' threw.
+        cObjectMgr.DisposeObj(oStringList)
     End Sub
 
     Private Sub EventhandlerRcpLogout()
@@ -434,6 +471,10 @@ Public Class cRcpSvrCtrl
                   MideVia_MsgLevel_Error, Me.InstanceName, Me.m_sDisposeReason, "")
     End Sub
 
+    ''' <summary>
+    ''' Keeps a reason already set by logout or an RCP error, and takes sReason only when none
+    ''' exists. Dispose then raises evDisposed with that reason.
+    ''' </summary>
     Private Sub EventhandlerRcpDisconnect(eReason As DISCONNECTREASON, ByRef sReason As String)
         ' A reason already set by a logout or an RCP error wins over the disconnect reason, so the
         ' log and evDisposed show why the session ended.
@@ -446,6 +487,11 @@ Public Class cRcpSvrCtrl
         Me.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Returns True when the job runs for this connection, including when an equal job was already
+    ''' running for it. A port that is reserved, matches the client listen port, is held by another
+    ''' job, or cannot be listened on gives False with the cause in sCmt.
+    ''' </summary>
     Private Function StartForwardJob(sServerIpa As String, oForwardJobParams As cForwardJobParams, ByRef sCmt As String) As Boolean
         Dim bSuccess As Boolean
 
@@ -498,6 +544,9 @@ Public Class cRcpSvrCtrl
         Return bSuccess
     End Function
 
+    ''' <summary>
+    ''' Searches only this connection's jobs, so one client can never stop another client's job.
+    ''' </summary>
     Private Function StopForwardJob(oForwardJobParams As cForwardJobParams, ByRef sCmt As String) As Boolean
         For Each oForwardJob As cForwardJob In Me.m_loForwardJobs
             If oForwardJob.Params.IsEqual(oForwardJobParams) Then

@@ -29,6 +29,18 @@ Public Class cRcpSvrData
 
 
 #Region "constructor and destructor"
+    ''' <summary>
+    ''' A candidate for each connection on the client listen port; it claims the connection when the client asks
+    ''' for a data link.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New(cnstDataTransmitterServer, cnstDataProtocolName, True)
+        sh_iCnt += 1
+        m_iIdx = sh_iCnt
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("Idle")
+    End Sub
+
     Private Sub cRcpSvrData_evDispose() Handles Me.evDispose
         RaiseEvent evDisposed(Me)
     End Sub
@@ -127,6 +139,7 @@ Public Class cRcpSvrData
             Me.InstanceName = "RcpSvrData[" & m_iIdx & "].TCP[" & Me.Tcp.index & "] " & Me.RemoteRcpEndpointDescription
 
             'make sure that all the data is in one buffer (a connect request can be send in 2 partial buffers
+            ' Assume that first Data is the command "connect" (only then we know that this is a data connection)
             Static sBuffer As String = ""
             sBuffer &= Encoding.Default.GetString(abyData)
 
@@ -136,7 +149,7 @@ Public Class cRcpSvrData
                 Dim iPosCarriageReturnInBuffer As Integer = InStr(iPosConnectCommand, sBuffer, vbCr)
                 If iPosCarriageReturnInBuffer > 0 Then
                     Dim sFirstCmdRequest As String = Mid(sBuffer, iPosConnectCommand, iPosCarriageReturnInBuffer - iPosConnectCommand)
-                    Dim cnstConnectHeader As String = "connect TcpDataTransmitterClient["
+                    Dim cnstConnectHeader As String = "connect " & cnstDataTransmitterClient & "["
                     If sFirstCmdRequest.StartsWith(cnstConnectHeader) Then
                         sFirstCmdRequest = sFirstCmdRequest.Substring(cnstConnectHeader.Length)
                         Dim iPosCloseBracket = InStr(sFirstCmdRequest, "]")
@@ -144,8 +157,9 @@ Public Class cRcpSvrData
                             Dim sConnectionTag As String = sFirstCmdRequest.Substring(0, iPosCloseBracket - 1)
                             sFirstCmdRequest = sFirstCmdRequest.Substring(iPosCloseBracket)
 
-                            If sFirstCmdRequest.StartsWith(" to REMOTE_TCP_DATA") Then
-                                Dim MyCmd As String = Trim(sFirstCmdRequest.Substring(" to ".Length + "REMOTE_TCP_DATA".Length))
+                            ' now we have: " to REMOTE_TCP_DATA ..."
+                            If sFirstCmdRequest.StartsWith(" to " & cnstDataProtocolName) Then
+                                Dim MyCmd As String = Trim(sFirstCmdRequest.Substring(" to ".Length + cnstDataProtocolName.Length))
                                 If Len(MyCmd) Then
                                     Dim oCmd As New cStringList(MyCmd, " ", "=")
                                     Dim sSecKey As String = oCmd.GetValue("acryt", "")
@@ -200,6 +214,9 @@ Public Class cRcpSvrData
         '---------------------------------------------------------------------------------------------------------------
         p_losStatus(m_iMyStatusIdx) = "closed"
         MideVia_Msg(Me, MsgLevel.notice, Me.InstanceName, "TCP closed in connection to " & Me.RemoteRcpEndpointDescription)
+
+        'Normally, shall the local output stream will be disposed If tcp connection stream gets disposed.
+        'This happens after connections closed On correspondig ctlTcp is disposed.
 
         Me.Dispose()
     End Sub

@@ -23,6 +23,21 @@ Public Class cSrcNet
 #End Region
 
 
+#Region "constructor"
+    ''' <summary>
+    ''' Takes the connection a source has made to a forward job's port.
+    ''' </summary>
+    Public Sub New(oTcp As ctlTcpRcp)
+        MyBase.New(cnstLocalEndpoint, "TCP", True)
+        sh_iCnt += 1
+        m_iIdx = sh_iCnt
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("Idle")
+        Me.InstanceName = "SrcNet[" & m_iIdx & "].TCP[" & oTcp.index & "]"
+        Me.AttachTcp(oTcp)
+    End Sub
+#End Region
+
 #Region "Events"
 
 

@@ -133,7 +133,7 @@ Public Class frmMainBase
 
   Protected Event evSendLogMsg(ByRef sMsg As String, ByVal logmsgtyp As Logging.LMT)
 
-  Private Sub WriteLogFileHandler(ByVal sLogEntry As String, ByVal sLogFilePathName As String, ByRef bProcessed As Boolean, ByRef bSuccess As Boolean)
+  Private Sub WriteLogFileHandler(ByRef sLogEntry As String, ByRef sLogFilePathName As String, ByRef bProcessed As Boolean, ByRef bSuccess As Boolean)
     My.Forms.frmConfig.Log(sLogEntry)
     ' The entry goes to the config window's log instead of the given file path.
     bSuccess = True

@@ -42,6 +42,13 @@ Public Class cTcpMgr
   Private m_iMaxTcpConnections As Integer = 0
   Friend m_iTcpConnections As Integer = 0
 
+  ''' <summary>
+  ''' The accepted connections open now, and their limit; shown by the programs' TCP manager button.
+  ''' </summary>
+  Public Overrides Function ToString() As String
+    Return "Accepted TCP connections open: " & m_iTcpConnections & If(m_iMaxTcpConnections > 0, " (at most " & m_iMaxTcpConnections & ")", "")
+  End Function
+
 #Region "Init, Listen"
 
   ''' <summary>

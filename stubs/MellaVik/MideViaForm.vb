@@ -16,9 +16,25 @@ Public Class MideViaForm
 
    Public Property HoldInstance As Boolean = True
 
+   Private m_bActivated As Boolean = False
+
    Protected Overrides Sub OnLoad(e As EventArgs)
       MyBase.OnLoad(e)
       RaiseEvent evLanguage()
+   End Sub
+
+   Protected Overrides Sub OnActivated(e As EventArgs)
+      m_bActivated = True
+      MyBase.OnActivated(e)
+   End Sub
+
+   ''' <summary>
+   ''' A shown form is activated; under X without a window manager Mono activates none, so a form that wasn't is
+   ''' activated here once, and the start-up that forms do on activation runs.
+   ''' </summary>
+   Protected Overrides Sub OnShown(e As EventArgs)
+      MyBase.OnShown(e)
+      BeginInvoke(New Action(Sub() If Not m_bActivated Then OnActivated(EventArgs.Empty)))
    End Sub
 
    Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)

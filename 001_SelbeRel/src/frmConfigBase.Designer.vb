@@ -1,0 +1,204 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmConfigBase
+  Inherits MellaVik.MideViaForm
+
+  'Required by the Windows Form Designer
+  Private components As System.ComponentModel.IContainer
+
+  <System.Diagnostics.DebuggerStepThrough()> _
+  Private Sub InitializeComponent()
+    Me.pbOemLogo = New System.Windows.Forms.PictureBox()
+    Me.cbShowLogWin = New System.Windows.Forms.Button()
+    Me.cbShowSystemMonitor = New System.Windows.Forms.Button()
+    Me.cbShowObjectMgr = New System.Windows.Forms.Button()
+    Me.cbShowTcpMgr = New System.Windows.Forms.Button()
+    Me.cbShowMsgWin = New System.Windows.Forms.Button()
+    Me.chbUpdateTablesCyclically = New System.Windows.Forms.CheckBox()
+    Me.chbEnableSendingDnsInfos = New System.Windows.Forms.CheckBox()
+    Me.labInstanceName = New System.Windows.Forms.Label()
+    Me.tbInstanceName = New System.Windows.Forms.TextBox()
+    Me.ctlLogSelection1 = New MellaVik.ctlLogSelection()
+    Me.tbMsg = New System.Windows.Forms.TextBox()
+    Me.tbLog = New System.Windows.Forms.TextBox()
+    CType(Me.pbOemLogo, System.ComponentModel.ISupportInitialize).BeginInit()
+    Me.SuspendLayout()
+    '
+    'pbOemLogo
+    '
+    Me.pbOemLogo.Location = New System.Drawing.Point(1, 1)
+    Me.pbOemLogo.Name = "pbOemLogo"
+    Me.pbOemLogo.Size = New System.Drawing.Size(268, 46)
+    Me.pbOemLogo.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+    Me.pbOemLogo.TabIndex = 0
+    Me.pbOemLogo.TabStop = False
+    '
+    'cbShowLogWin
+    '
+    Me.cbShowLogWin.Location = New System.Drawing.Point(1, 74)
+    Me.cbShowLogWin.Margin = New System.Windows.Forms.Padding(2)
+    Me.cbShowLogWin.Name = "cbShowLogWin"
+    Me.cbShowLogWin.Size = New System.Drawing.Size(268, 24)
+    Me.cbShowLogWin.TabIndex = 1
+    Me.cbShowLogWin.TabStop = False
+    Me.cbShowLogWin.Text = "Log window"
+    Me.cbShowLogWin.UseVisualStyleBackColor = True
+    '
+    'cbShowSystemMonitor
+    '
+    Me.cbShowSystemMonitor.Location = New System.Drawing.Point(1, 98)
+    Me.cbShowSystemMonitor.Margin = New System.Windows.Forms.Padding(2)
+    Me.cbShowSystemMonitor.Name = "cbShowSystemMonitor"
+    Me.cbShowSystemMonitor.Size = New System.Drawing.Size(268, 24)
+    Me.cbShowSystemMonitor.TabIndex = 2
+    Me.cbShowSystemMonitor.TabStop = False
+    Me.cbShowSystemMonitor.Text = "System monitor"
+    Me.cbShowSystemMonitor.UseVisualStyleBackColor = True
+    '
+    'cbShowObjectMgr
+    '
+    Me.cbShowObjectMgr.Location = New System.Drawing.Point(1, 122)
+    Me.cbShowObjectMgr.Margin = New System.Windows.Forms.Padding(2)
+    Me.cbShowObjectMgr.Name = "cbShowObjectMgr"
+    Me.cbShowObjectMgr.Size = New System.Drawing.Size(268, 24)
+    Me.cbShowObjectMgr.TabIndex = 3
+    Me.cbShowObjectMgr.TabStop = False
+    Me.cbShowObjectMgr.Text = "Object manager"
+    Me.cbShowObjectMgr.UseVisualStyleBackColor = True
+    '
+    'cbShowTcpMgr
+    '
+    Me.cbShowTcpMgr.Location = New System.Drawing.Point(1, 146)
+    Me.cbShowTcpMgr.Margin = New System.Windows.Forms.Padding(2)
+    Me.cbShowTcpMgr.Name = "cbShowTcpMgr"
+    Me.cbShowTcpMgr.Size = New System.Drawing.Size(268, 24)
+    Me.cbShowTcpMgr.TabIndex = 4
+    Me.cbShowTcpMgr.TabStop = False
+    Me.cbShowTcpMgr.Text = "TCP manager"
+    Me.cbShowTcpMgr.UseVisualStyleBackColor = True
+    '
+    'cbShowMsgWin
+    '
+    Me.cbShowMsgWin.Location = New System.Drawing.Point(1, 170)
+    Me.cbShowMsgWin.Margin = New System.Windows.Forms.Padding(2)
+    Me.cbShowMsgWin.Name = "cbShowMsgWin"
+    Me.cbShowMsgWin.Size = New System.Drawing.Size(268, 24)
+    Me.cbShowMsgWin.TabIndex = 5
+    Me.cbShowMsgWin.TabStop = False
+    Me.cbShowMsgWin.Text = "Messages"
+    Me.cbShowMsgWin.UseVisualStyleBackColor = True
+    '
+    'chbUpdateTablesCyclically
+    '
+    Me.chbUpdateTablesCyclically.Checked = True
+    Me.chbUpdateTablesCyclically.CheckState = System.Windows.Forms.CheckState.Checked
+    Me.chbUpdateTablesCyclically.Location = New System.Drawing.Point(3, 196)
+    Me.chbUpdateTablesCyclically.Name = "chbUpdateTablesCyclically"
+    Me.chbUpdateTablesCyclically.Size = New System.Drawing.Size(266, 17)
+    Me.chbUpdateTablesCyclically.TabIndex = 6
+    Me.chbUpdateTablesCyclically.TabStop = False
+    Me.chbUpdateTablesCyclically.Text = "Update tables cyclically"
+    Me.chbUpdateTablesCyclically.UseVisualStyleBackColor = True
+    '
+    'chbEnableSendingDnsInfos
+    '
+    Me.chbEnableSendingDnsInfos.Checked = True
+    Me.chbEnableSendingDnsInfos.CheckState = System.Windows.Forms.CheckState.Checked
+    Me.chbEnableSendingDnsInfos.Location = New System.Drawing.Point(3, 213)
+    Me.chbEnableSendingDnsInfos.Name = "chbEnableSendingDnsInfos"
+    Me.chbEnableSendingDnsInfos.Size = New System.Drawing.Size(266, 17)
+    Me.chbEnableSendingDnsInfos.TabIndex = 7
+    Me.chbEnableSendingDnsInfos.TabStop = False
+    Me.chbEnableSendingDnsInfos.Text = "Send DNS names of sources to clients"
+    Me.chbEnableSendingDnsInfos.UseVisualStyleBackColor = True
+    '
+    'labInstanceName
+    '
+    Me.labInstanceName.Location = New System.Drawing.Point(274, 4)
+    Me.labInstanceName.Name = "labInstanceName"
+    Me.labInstanceName.Size = New System.Drawing.Size(90, 16)
+    Me.labInstanceName.TabIndex = 8
+    Me.labInstanceName.Text = "Instance name:"
+    Me.labInstanceName.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+    '
+    'tbInstanceName
+    '
+    Me.tbInstanceName.Location = New System.Drawing.Point(366, 2)
+    Me.tbInstanceName.Name = "tbInstanceName"
+    Me.tbInstanceName.Size = New System.Drawing.Size(220, 20)
+    Me.tbInstanceName.TabIndex = 9
+    '
+    'ctlLogSelection1
+    '
+    Me.ctlLogSelection1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+    Me.ctlLogSelection1.Location = New System.Drawing.Point(274, 26)
+    Me.ctlLogSelection1.Name = "ctlLogSelection1"
+    Me.ctlLogSelection1.Size = New System.Drawing.Size(150, 262)
+    Me.ctlLogSelection1.TabIndex = 10
+    '
+    'tbMsg
+    '
+    Me.tbMsg.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+    Me.tbMsg.Location = New System.Drawing.Point(428, 26)
+    Me.tbMsg.Multiline = True
+    Me.tbMsg.Name = "tbMsg"
+    Me.tbMsg.ReadOnly = True
+    Me.tbMsg.ScrollBars = System.Windows.Forms.ScrollBars.Both
+    Me.tbMsg.Size = New System.Drawing.Size(280, 128)
+    Me.tbMsg.TabIndex = 11
+    Me.tbMsg.WordWrap = False
+    '
+    'tbLog
+    '
+    Me.tbLog.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+    Me.tbLog.Location = New System.Drawing.Point(428, 158)
+    Me.tbLog.Multiline = True
+    Me.tbLog.Name = "tbLog"
+    Me.tbLog.ReadOnly = True
+    Me.tbLog.ScrollBars = System.Windows.Forms.ScrollBars.Both
+    Me.tbLog.Size = New System.Drawing.Size(280, 130)
+    Me.tbLog.TabIndex = 12
+    Me.tbLog.WordWrap = False
+    '
+    'frmConfigBase
+    '
+    Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+    Me.ClientSize = New System.Drawing.Size(711, 321)
+    Me.Controls.Add(Me.pbOemLogo)
+    Me.Controls.Add(Me.cbShowLogWin)
+    Me.Controls.Add(Me.cbShowSystemMonitor)
+    Me.Controls.Add(Me.cbShowObjectMgr)
+    Me.Controls.Add(Me.cbShowTcpMgr)
+    Me.Controls.Add(Me.cbShowMsgWin)
+    Me.Controls.Add(Me.chbUpdateTablesCyclically)
+    Me.Controls.Add(Me.chbEnableSendingDnsInfos)
+    Me.Controls.Add(Me.labInstanceName)
+    Me.Controls.Add(Me.tbInstanceName)
+    Me.Controls.Add(Me.ctlLogSelection1)
+    Me.Controls.Add(Me.tbMsg)
+    Me.Controls.Add(Me.tbLog)
+    Me.Name = "frmConfigBase"
+    Me.Text = " Configuration and Monitoring"
+    CType(Me.pbOemLogo, System.ComponentModel.ISupportInitialize).EndInit()
+    Me.ResumeLayout(False)
+    Me.PerformLayout()
+
+  End Sub
+
+  Friend WithEvents pbOemLogo As System.Windows.Forms.PictureBox
+  Friend WithEvents cbShowLogWin As System.Windows.Forms.Button
+  Friend WithEvents cbShowSystemMonitor As System.Windows.Forms.Button
+  Friend WithEvents cbShowObjectMgr As System.Windows.Forms.Button
+  Friend WithEvents cbShowTcpMgr As System.Windows.Forms.Button
+  Friend WithEvents cbShowMsgWin As System.Windows.Forms.Button
+  Friend WithEvents chbUpdateTablesCyclically As System.Windows.Forms.CheckBox
+  Friend WithEvents chbEnableSendingDnsInfos As System.Windows.Forms.CheckBox
+  Friend WithEvents labInstanceName As System.Windows.Forms.Label
+  Friend WithEvents tbInstanceName As System.Windows.Forms.TextBox
+  Friend WithEvents ctlLogSelection1 As MellaVik.ctlLogSelection
+  Friend WithEvents tbMsg As System.Windows.Forms.TextBox
+  Friend WithEvents tbLog As System.Windows.Forms.TextBox
+End Class
