@@ -23,7 +23,7 @@ Public Class cRcpClntData
     Public Event evDataSentToServer(Sender As Object, abyData As Byte())
 
     'Event, wenn technischer Verbindungsfehler festgestellt wurde -----------------------------------------------------------------
-    Public Event evNetworkError(Sender As Object, oNetworkError As cNetworkError)
+    Public Shadows Event evNetworkError(Sender As Object, oNetworkError As cNetworkError)
 
     Private Sub Me_evDispose() Handles Me.evDispose
         RaiseEvent evDisposing(Me)
@@ -222,7 +222,7 @@ Public Class cRcpClntData
 
     End Sub
 
-    Private Sub cRcpClntData_evNetworkError(Sender As Object, oNetworkError As cNetworkError) Handles Me.evTcpNetworkError
+    Private Sub cRcpClntData_evNetworkError(Sender As Object, oNetworkError As cNetworkError) Handles MyBase.evNetworkError
 
         'RASTER Me-EREIGNIS-HANDLER ----------------------------- MODULSPEZIFISCHER EHDLR ---
         oNetworkError.ThisErrorWasHandledBy(Me)

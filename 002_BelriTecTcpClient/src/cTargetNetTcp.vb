@@ -19,6 +19,24 @@ Public Class cTargetNetTcp
     Private m_i64BytesReceivedX As Long ' just the accumulated overall value - not used
     Private m_i64BytesReceived As Long ' the bytes, which could be sent to the application and which the app. has hopefully handled
 
+    Public Sub New()
+        MyBase.New(cnstLocalEndpoint, "TCP", True)
+        sh_iCnt += 1
+        m_iIdx = sh_iCnt
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("Idle")
+        m_qData = New System.Collections.Concurrent.ConcurrentQueue(Of Byte())
+        InstanceName = "TargetNetTcp[" & m_iIdx & "]"
+
+        AddHandler evDnsResultLocal, AddressOf EventhandlerDnsResultLocal
+        AddHandler evDnsResultRemote, AddressOf EventhandlerDnsResultRemote
+        AddHandler evTcpConnected, AddressOf EventhandlerTcpConnected
+        AddHandler evTcpIncomingBytes, AddressOf EventhandlerTcpIncomingData
+        AddHandler evTcpSent, AddressOf EventhandlerTcpSent
+        AddHandler evNetworkError, AddressOf EventhandlerNetworkError
+        AddHandler evTcpClosed, AddressOf EventhandlerClosed
+    End Sub
+
     ''' <summary>
     ''' Detaches the handlers for the base events so a disposed instance no longer receives them.
     ''' </summary>

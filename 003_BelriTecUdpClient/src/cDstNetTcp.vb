@@ -4,15 +4,28 @@ Imports MellaVik
 
 Public Class cDstNetTcp
     Inherits cRcpBase
-    Implements IDstNet
+    Implements ITargetNet
 
     Shared sh_iCnt As Integer = 0
     Private m_qData As New ConcurrentQueue(Of Byte())
 
+    Public Sub New()
+        MyBase.New()
+        sh_iCnt += 1
+        MyBase.InstanceName = "DstNetTcp[" & sh_iCnt & "]"
+        AddHandler MyBase.evDnsResultLocal, AddressOf EventhandlerDnsResultLocal
+        AddHandler MyBase.evDnsResultRemote, AddressOf EventhandlerDnsResultRemote
+        AddHandler MyBase.evTcpConnected, AddressOf EventhandlerTcpConnected
+        AddHandler MyBase.evTcpIncomingBytes, AddressOf EventhandlerTcpIncomingData
+        AddHandler MyBase.evTcpSent, AddressOf EventhandlerTcpSent
+        AddHandler MyBase.evNetworkError, AddressOf EventhandlerNetworkError
+        AddHandler MyBase.evTcpClosed, AddressOf EventhandlerClosed
+    End Sub
+
     ''' <summary>
     ''' Detaches every base-event handler so that a disposed instance stops forwarding events.
     ''' </summary>
-    Private Sub Me_evDispose()
+    Private Sub Me_evDispose() Handles MyBase.evDispose
         RemoveHandler MyBase.evDnsResultLocal, AddressOf EventhandlerDnsResultLocal
         RemoveHandler MyBase.evDnsResultRemote, AddressOf EventhandlerDnsResultRemote
         RemoveHandler MyBase.evTcpConnected, AddressOf EventhandlerTcpConnected
@@ -25,22 +38,22 @@ Public Class cDstNetTcp
 #Region "Events"
 
     ''' <summary>
-    ''' These events are private and can be reached only through IDstNet.
+    ''' These events are private and can be reached only through ITargetNet.
     ''' </summary>
-    Private Event IDstNet_evConnected As IDstNet.evConnectedEventHandler Implements IDstNet.evConnected
-    Private Event IDstNet_evDnsResultLocal(oIDstNet As IDstNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements IDstNet.evDnsResultLocal
-    Private Event IDstNet_evDnsResultRemote(oIDstNet As IDstNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements IDstNet.evDnsResultRemote
-    Private Event IDstNet_evDataReceived(OIDstnet As IDstNet, ByVal aby() As Byte) Implements IDstNet.evDataReceived
-    Private Event IDstNet_evNetworkError(oIDstNet As IDstNet, oNetworkError As cNetworkError) Implements IDstNet.evNetworkError
-    Private Event IDstNet_evClosed As IDstNet.evClosedEventHandler Implements IDstNet.evClosed
+    Private Event IDstNet_evConnected As ITargetNet.evConnectedEventHandler Implements ITargetNet.evConnected
+    Private Event IDstNet_evDnsResultLocal(oIDstNet As ITargetNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements ITargetNet.evDnsResultLocal
+    Private Event IDstNet_evDnsResultRemote(oIDstNet As ITargetNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements ITargetNet.evDnsResultRemote
+    Private Event IDstNet_evDataReceived(OIDstnet As ITargetNet, ByVal aby() As Byte) Implements ITargetNet.evDataReceived
+    Private Event IDstNet_evNetworkError(oIDstNet As ITargetNet, oNetworkError As cNetworkError) Implements ITargetNet.evNetworkError
+    Private Event IDstNet_evClosed As ITargetNet.evClosedEventHandler Implements ITargetNet.evClosed
 
 #End Region
 
-    Private Function Connect(ByVal sIpAddress As String, ByVal sIpPort As String) As Boolean Implements IDstNet.Connect
+    Private Function Connect(ByVal sIpAddress As String, ByVal sIpPort As String) As Boolean Implements ITargetNet.Connect
         Return MyBase.TcpConnect(sIpAddress, sIpPort, Nothing, True)
     End Function
 
-    Private Function Send(ByVal aby() As Byte) As Boolean Implements IDstNet.Send
+    Private Function Send(ByVal aby() As Byte) As Boolean Implements ITargetNet.Send
         ' Data is always queued first and then flushed in arrival order, so bytes sent before
         ' connecting wait instead of failing.
         m_qData.Enqueue(aby)
@@ -48,51 +61,51 @@ Public Class cDstNetTcp
     End Function
 
 
-    Private Function Disconnect() As Boolean Implements IDstNet.Disconnect
+    Private Function Disconnect() As Boolean Implements ITargetNet.Disconnect
         Return MyBase.TcpDisconnect
     End Function
 
-    Private Overloads Function ToString() As String Implements IDstNet.ToString
+    Private Overloads Function ToString() As String Implements ITargetNet.ToString
         Return MyBase.InstanceName
     End Function
 
-    ReadOnly Property SocketIndex As String Implements IDstNet.SocketIndex
+    ReadOnly Property SocketIndex As String Implements ITargetNet.SocketIndex
         Get
             Return MyBase.Tcp.index
         End Get
     End Property
 
-    ReadOnly Property LocalHost As String
+    ReadOnly Property LocalHost As String Implements ITargetNet.LocalHost
         Get
             Return MyBase.Tcp.LocalHost
         End Get
     End Property
 
-    ReadOnly Property LocalIP As String
+    ReadOnly Property LocalIP As String Implements ITargetNet.LocalIP
         Get
             Return MyBase.Tcp.LocalIP
         End Get
     End Property
 
-    ReadOnly Property LocalPort As Integer
+    ReadOnly Property LocalPort As Integer Implements ITargetNet.LocalPort
         Get
             Return MyBase.Tcp.LocalPort
         End Get
     End Property
 
-    ReadOnly Property RemoteIP As String
+    ReadOnly Property RemoteIP As String Implements ITargetNet.RemoteIP
         Get
             Return MyBase.Tcp.RemoteIP
         End Get
     End Property
 
-    ReadOnly Property RemotePort As Integer
+    ReadOnly Property RemotePort As Integer Implements ITargetNet.RemotePort
         Get
             Return MyBase.Tcp.RemotePort
         End Get
     End Property
 
-    ReadOnly Property RemoteDnsName As String Implements IDstNet.RemoteDnsName
+    ReadOnly Property RemoteDnsName As String Implements ITargetNet.RemoteDnsName
         Get
             Return MyBase.RemoteDnsName
         End Get
@@ -101,14 +114,14 @@ Public Class cDstNetTcp
     ''' <summary>
     ''' This counts queued chunks, not bytes.
     ''' </summary>
-    ReadOnly Property QueueSizeSend As Integer Implements IDstNet.QueueSizeSend
+    ReadOnly Property QueueSizeSend As Integer Implements ITargetNet.QueueSizeSend
         Get
             Return m_qData.Count
         End Get
     End Property
 
     Private m_i64BytesReceived As Int64
-    ReadOnly Property BytesReceived As Int64 Implements IDstNet.BytesReceived
+    ReadOnly Property BytesReceived As Int64 Implements ITargetNet.BytesReceived
         Get
             Return m_i64BytesReceived
         End Get

@@ -16,7 +16,7 @@ Public Class cRcpClntCtrl : Inherits cRcpClntNplBase
    Private m_sServerInstanceName As String = ""
 
    Public Sub New()
-      MyBase.New("BelriTecUDPClient", "REMOTE_TCP_RCP", Environment.MachineName, "YOUR_RCP_KEY", "0.0.0.1")
+      MyBase.New("BelriTecUDPClient", "REMOTE_TCP_RCP", Environment.MachineName, "<RCP_KEY_PLACEHOLDER>", "0.0.0.1")
       ' Index of the status entry added on the next line, taken before the Add so it points at
       ' "New".
       m_iMyStatusIdx = MyBase.p_losStatus.Count

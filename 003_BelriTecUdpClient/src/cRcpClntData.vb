@@ -3,6 +3,19 @@ Public Class cRcpClntData
 
 #Region "member"
     Public Shared sh_iCnt As Integer = 0
+    'Protokollstufe: First client, then server:
+
+    ' [TCP-Client]
+    'Create TcpClient
+    'send: "connect TcpDataTransmitterClient[1] to REMOTE_TCP_DATA acryt=<key>[\r\n]"
+    'wait for: "connect OK, target=127.0.0.1:58685[\r\n]"
+    'connection established
+    'send: "0000, first data from Client"[\r\n]
+
+    ' [TCP-Server]
+    'receive   '"connect TcpDataTransmitterClient[1] to REMOTE_TCP_DATA acryt=<key>[\r\n]"
+    'send: "connect OK, target=127.0.0.1:58685[\r\n]"
+    'send: "0000, first data from Server"[\r\n]
 #End Region
 
 #Region "event"
@@ -10,9 +23,20 @@ Public Class cRcpClntData
     Public Event evTargetParamsReceived(ByVal oSender As cRcpClntData, ByVal sTargetHostName As String, ByVal sTargetServerParam As String)
     Public Event evDataReceivedFromServer(ByVal oSender As cRcpClntData, ByVal abyData() As Byte)
     Public Event evDataSentToServer(ByVal rRcpClntData As cRcpClntData, ByVal abySentToServer() As Byte)
-    Public Shadows Event evNetworkError(ByVal Sender As Object, ByVal oNetworkError As TelveRen.cNetworkError)
+    Public Shadows Event evNetworkError(ByVal Sender As cRcpClntData, ByVal oNetworkError As TelveRen.cNetworkError)
     Public Event evDisposing(ByVal oSender As cRcpClntData)
 #End Region
+
+    ''' <summary>
+    ''' The data link speaks REMOTE_TCP_DATA, the protocol the server's data module claims a connection for.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New("TcpDataTransmitterClient", "REMOTE_TCP_DATA", True)
+        sh_iCnt += 1
+        m_iIdx = sh_iCnt
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("New")
+    End Sub
 
     Private Sub Me_evDispose() Handles Me.evDispose
         ' Listeners are notified while the connection is still open.
@@ -69,6 +93,7 @@ Public Class cRcpClntData
     End Property
 
     Private m_iIdx As Integer
+    Private ReadOnly m_iMyStatusIdx As Integer
     Private m_i64DataLinkId As Long
     Private m_bEncrypt As Boolean
 
@@ -126,7 +151,7 @@ Public Class cRcpClntData
         If TcpSend(sHandshake & ControlChars.CrLf) Then
             'RCP-Data gesendet
             If m_bEncrypt Then
-                Dim oSec As New MellaVik.cSEC("<SECURE_CONNECTION_KEY>")
+                Dim oSec As New MellaVik.cSEC("<SEC_KEY_PLACEHOLDER>")
                 ' ToArray makes a new array, so Encode does not work on abyAesKey itself.
                 Dim abyData() As Byte = abyAesKey.ToArray
                 If oSec.Encode(abyData) Then

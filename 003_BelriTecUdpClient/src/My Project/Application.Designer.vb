@@ -1,0 +1,25 @@
+'------------------------------------------------------------------------------
+' The start of the client: frmMain is the main form, and the program ends after it has closed.
+'------------------------------------------------------------------------------
+
+Option Strict On
+Option Explicit On
+
+Namespace My
+
+   Partial Friend Class MyApplication
+
+      <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+      Public Sub New()
+         MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+         Me.IsSingleInstance = False
+         Me.EnableVisualStyles = True
+         Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+      End Sub
+
+      <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+      Protected Overrides Sub OnCreateMainForm()
+         Me.MainForm = Global.BelriTecUdp_Client.frmMain
+      End Sub
+   End Class
+End Namespace
