@@ -72,8 +72,22 @@ Public Class ClientTests
       Assert.True(UiPump.WaitFor(Function() m_oClnt.cbConnect.BackColor <> Color.Yellow), m_oClnt.labStatus.Text)
    End Sub
 
+   ''' <summary>
+   ''' Enters a job into the table's new row as a user does: each cell is made current, edited and left, the protocol
+   ''' picked from its drop-down.
+   ''' </summary>
    Private Function AddForwardJob(iServerPort As Integer, iDstPort As Integer, sProtocol As String) As DataGridViewRow
-      Return m_oClnt.dgvCfgFwdTable.Rows(m_oClnt.dgvCfgFwdTable.Rows.Add(CStr(iServerPort), "127.0.0.1", CStr(iDstPort), sProtocol, "Start"))
+      Dim oGrid As DataGridView = m_oClnt.dgvCfgFwdTable
+      Dim oRow As DataGridViewRow = oGrid.Rows(oGrid.NewRowIndex)
+      Dim asValues() As String = {CStr(iServerPort), "127.0.0.1", CStr(iDstPort), sProtocol}
+      For i As Integer = 0 To asValues.Length - 1
+         oGrid.CurrentCell = oRow.Cells(i)
+         Assert.True(oGrid.BeginEdit(True))
+         If TypeOf oGrid.EditingControl Is ComboBox Then CType(oGrid.EditingControl, ComboBox).SelectedItem = asValues(i) Else oGrid.EditingControl.Text = asValues(i)
+      Next
+      oGrid.CurrentCell = oRow.Cells(0)
+      UiPump.Pump(50)
+      Return oRow
    End Function
 
    Private Sub Click(oRow As DataGridViewRow, oColumn As DataGridViewColumn)
@@ -186,6 +200,17 @@ Public Class ClientTests
    ''' and the login is taken again.
    ''' </summary>
    <Fact>
+   Public Sub Connect_WithoutAHost_ShowsTheReason()
+      Run(Sub()
+             Forms.frmConfig.chbAutoReconnect.Checked = False
+             m_oClnt.cbConnect.PerformClick()
+             Assert.Equal(Color.Red, m_oClnt.cbConnect.BackColor)
+             Assert.Equal("Connect: invalid server address or port ':53642'", m_oClnt.labStatus.Text)
+             Assert.Equal("Connect", m_oClnt.cbConnect.Text)
+          End Sub)
+   End Sub
+
+   <Fact>
    Public Sub Connect_WarnsOfAServerOlderThanTheMinimumVersion()
       Run(Sub()
              Connect()
@@ -214,6 +239,7 @@ Public Class ClientTests
              frm.cbDisconnectAllClients.PerformClick()
              UiPump.Pump(3000)
              Assert.Equal(SystemColors.Control, m_oClnt.cbConnect.BackColor)
+             Assert.Equal("Connect", m_oClnt.cbConnect.Text)
           End Sub)
    End Sub
 

@@ -58,7 +58,10 @@ Public Class cRcpClntCtrl : Inherits cRcpClntNplBase
 
       ' The encryption choice is read from the config checkbox at connect time, so changing it
       ' later needs a reconnect.
-      RcpConnect(sIpAddress, "", sIpPort, sRcpPwd, asInstanceInfo, iRcpLoginTimeoutSec, frmConfig.chbEncryptTcpToServer.Checked)
+      ' A connect that can't begin (no host, no valid port) ends like a refused login.
+      If Not RcpConnect(sIpAddress, "", sIpPort, sRcpPwd, asInstanceInfo, iRcpLoginTimeoutSec, frmConfig.chbEncryptTcpToServer.Checked) Then
+         EventhandlerRcpError("Connect", "invalid server address or port '" & sIpAddress & ":" & sIpPort & "'")
+      End If
    End Sub
 
    Public Overrides Function ToString() As String

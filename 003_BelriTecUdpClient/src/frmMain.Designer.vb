@@ -128,6 +128,9 @@ Partial Class frmMain
         Me.dgvCfgFwdTable.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        ' A binding context of its own: Mono's combo box cell asks for one when it begins to edit, and the first one,
+        ' made then, would rebind the table in the middle of the edit.
+        Me.dgvCfgFwdTable.BindingContext = New System.Windows.Forms.BindingContext()
         Me.dgvCfgFwdTable.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dgvCfgFwdTable.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.colServerPort, Me.colDstIpa, Me.colDstPort, Me.colProtocol, Me.colStartStop, Me.colStatus, Me.colAcknowledgement, Me.colLogger, Me.colDataLogger})
         Me.dgvCfgFwdTable.Location = New System.Drawing.Point(0, 58)

@@ -46,12 +46,12 @@ Public Class frmMain
         Me.HoldInstance = False
         Text = " " & Application.ProductName & " " & Application.ProductVersion & " @ " & Environment.MachineName
         MideVia_Init("", "0", "de-DE", False, ",", Nothing)
+        ' The config page is made before the log and the messages go to it; it reads the stored parameters when it is
+        ' loaded.
+        AddHandler frmConfig.evCfgParamChanged, AddressOf EventhandlerCfgParamChanged
         AddHandler MellaVik.MellaVik.evMsg, AddressOf MsgHandler
         AddHandler LogMgr.evWriteLogFile, AddressOf WriteLogFileHandler
         LogMgr.InitLogMgr(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-
-        ' The config page reads the stored parameters when it is loaded.
-        AddHandler frmConfig.evCfgParamChanged, AddressOf EventhandlerCfgParamChanged
         frmConfig.Show()
         frmConfig.Hide()
         If Len(tbServerPort.Text) = 0 Then tbServerPort.Text = cnstDefaultServerPort
@@ -185,10 +185,12 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' The server stops the jobs of a lost connection.
+    ''' The server stops the jobs of a lost connection. Without auto reconnect the button offers to connect again.
     ''' </summary>
     Private Sub m_oRcpClntCtrl_evDisconnected() Handles m_oRcpClntCtrl.evDisconnected
         m_bOnline = False
+        If Not frmConfig.chbAutoReconnect.Checked Then m_bConnectWanted = False
+        cbConnect.Text = If(m_bConnectWanted, "Disconnect", "Connect")
         If cbConnect.BackColor <> Color.Red Then
             cbConnect.BackColor = SystemColors.Control
             labStatus.Text = "Disconnected from " & m_oRcpClntCtrl.RemoteRcpEndpointDescription
@@ -253,11 +255,16 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' A job the user has begun to enter is a TCP job, not started.
+    ''' A job the user has begun to enter is a TCP job, not started. Mono reads the cells of the grid's new row as empty
+    ''' until its first edit has ended, so such a row is taken up once it is a row of the table.
     ''' </summary>
     Private Sub dgvCfgFwdTable_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles dgvCfgFwdTable.CellValueChanged
         If e.RowIndex < 0 OrElse e.ColumnIndex > eFwdCols.Protocol Then Exit Sub
         Dim oRow As DataGridViewRow = dgvCfgFwdTable.Rows(e.RowIndex)
+        If oRow.IsNewRow Then
+            BeginInvoke(Sub() If oRow.Index >= 0 AndAlso Not oRow.IsNewRow Then dgvCfgFwdTable_CellValueChanged(sender, New DataGridViewCellEventArgs(e.ColumnIndex, oRow.Index)))
+            Exit Sub
+        End If
         If oRow.Cells(eFwdCols.StartStop).Value Is Nothing Then oRow.Cells(eFwdCols.StartStop).Value = "Start"
         If oRow.Cells(eFwdCols.Protocol).Value Is Nothing Then oRow.Cells(eFwdCols.Protocol).Value = "TCP"
         SaveForwardJobs()
