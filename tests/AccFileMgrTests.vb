@@ -19,6 +19,7 @@ Public Class AccFileMgrTests
    ''' Opens the file as FileWatcher does; Nothing when no valid content arrives.
    ''' </summary>
    Private Function Open(sPath As String, sKey As String, eMethod As eEncryptionMethod) As cActiveFileString
+      UiPump.Install()
       Dim oFile As New cActiveFileString(sPath, "", Text.Encoding.UTF8, True, True, True, sKey, False, False, eMethod)
       Dim bValid As Boolean = False
       AddHandler oFile.evContentValid, Sub(o) bValid = True
@@ -62,6 +63,7 @@ Public Class AccFileMgrTests
 
    <Fact>
    Public Sub MultipointCopy_ReportsEachDestination_AndDeleteRemovesTheSource()
+      UiPump.Install()
       cMultipointFileX.MPF_Init("", True, 20UI)
       Dim sSrc As String = Path.Combine(m_sDir, "src.txt")
       File.WriteAllText(sSrc, "x")

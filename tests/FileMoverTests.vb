@@ -25,6 +25,7 @@ Public Class FileMoverTests
 
    <Fact>
    Public Sub EveryFileGoesToEveryDestination_WithItsSubfolder_AndLeavesTheSource()
+      UiPump.Install()
       Dim asSrc() As String = {MakeFile("in1/a.txt"), MakeFile("in1/sub/b.txt"), MakeFile("in2/c.txt")}
       Dim oMove As New cMoveMulFileAsync(Path.Combine(m_sRoot, "in1") & "|" & Path.Combine(m_sRoot, "in2"),
                                          Path.Combine(m_sRoot, "out1") & "|" & Path.Combine(m_sRoot, "out2"))
@@ -38,6 +39,7 @@ Public Class FileMoverTests
 
    <Fact>
    Public Sub AFailedCopyEndsInError_AndKeepsTheSource_WhileTheOtherDestinationsGetTheirCopy()
+      UiPump.Install()
       Dim sSrc As String = MakeFile("in/a.txt")
       Dim sBlocker As String = MakeFile("blocker")
       Dim losLog As New List(Of String)
@@ -55,6 +57,7 @@ Public Class FileMoverTests
 
    <Fact>
    Public Sub TheMonitorShowsTimeReactivityMemoryAndCounters()
+      UiPump.Install()
       Dim oMonitor As frmSystemMonitor = FileMover.My.MyProject.Forms.frmSystemMonitor
       oMonitor.Show()
       Dim sSrc As String = MakeFile("in/a.txt")

@@ -35,6 +35,7 @@ Public Class FileWatcherTests
    ''' Shows frmMain as "FileWatcher.exe" with these arguments starts it.
    ''' </summary>
    Private Function Start(ParamArray asArgs() As String) As frmMain
+      UiPump.Install()
       m_fiCmdLineArgs.SetValue(Nothing, New MellaVik.cStringList(String.Join(vbTab, {"FileWatcher.exe"}.Concat(asArgs)), vbTab))
       m_oForm = New frmMain
       m_oForm.Show()

@@ -22,6 +22,7 @@ Public Class NorriNixTests
 
   <Fact>
   Public Sub GetInfo_ListsTheProcessHoldingTheTcpPort_ThenPrependsThatItIsFree()
+    UiPump.Install()
     Dim oListener As New TcpListener(IPAddress.Loopback, 0)
     oListener.Start()
     Dim iPort As Integer = CType(oListener.LocalEndpoint, IPEndPoint).Port
@@ -39,6 +40,7 @@ Public Class NorriNixTests
 
   <Fact>
   Public Sub RepeatTime_RunsTheQueryAgainAndAgain()
+    UiPump.Install()
     m_oForm.chbLogging.Checked = False
     m_oForm.nudRepeatTimeSec.Value = 1
     Assert.True(UiPump.WaitFor(Function() m_oForm.tbResult.Text.StartsWith("Anfrage 3: "), 8000))
@@ -46,6 +48,7 @@ Public Class NorriNixTests
 
   <Fact>
   Public Sub NetStat_FindsTheUdpSocketThisTestHolds_AndRefusesAnUnknownProtocol()
+    UiPump.Install()
     Using oUdp As New UdpClient(New IPEndPoint(IPAddress.IPv6Loopback, 0))
       Dim iPort As Integer = CType(oUdp.Client.LocalEndPoint, IPEndPoint).Port
       Dim loci As List(Of TelveRen.cNetStat.cConnectionInfo) = Query(iPort, "udp")

@@ -144,6 +144,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_SendsBothWays_AndClosesFromEitherSide()
+    UiPump.Install()
     Dim oClient As cTestRcp = ListenAndConnect(0)
     Dim oServer As cTestRcp = m_loCandidates(0)
     Assert.True(oClient.TcpSend("hello server"))
@@ -168,6 +169,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_TheCandidateThatClaimsKeepsTheConnection_TheOthersAreDisposed()
+    UiPump.Install()
     m_loCandidates.AddRange({New cTestRcp("A:"), New cTestRcp("B:")})
     Dim oClient As cTestRcp = ListenAndConnect(10)
     oClient.TcpSend("B:hello")
@@ -181,6 +183,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_AConnectionNoCandidateClaims_IsClosedAfterTheClaimTime()
+    UiPump.Install()
     m_loCandidates.Add(New cTestRcp("A:"))
     Dim oClient As cTestRcp = ListenAndConnect(1)
     oClient.TcpSend("B:hello")
@@ -189,6 +192,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_TheListenersIpFilterRejects()
+    UiPump.Install()
     Dim oListen As ctlTcpRcp = TcpMgr.Listen(CStr(FreePort()), "127.0.0.1", True, 0)
     AddHandler oListen.evCheckIpAddress, Sub(sender As ctlTcpRcp, cep As IPEndPoint, ByRef bOk As Boolean) bOk = Not IPAddress.IsLoopback(cep.Address)
     m_loDispose.Add(New cDisconnect(oListen))
@@ -201,6 +205,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_ARefusedConnect_IsReportedAsNetworkError()
+    UiPump.Install()
     Dim oClient As New cTestRcp
     m_loDispose.Add(oClient)
     Assert.True(oClient.TcpConnect("127.0.0.1", CStr(FreePort())))
@@ -211,6 +216,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_ListenOnAPortInUse_GivesNothing()
+    UiPump.Install()
     Dim oListener As New TcpListener(IPAddress.Loopback, 0)
     oListener.Start()
     Try
@@ -222,6 +228,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_Aes_WorksBothWays_AcrossSplitPackets()
+    UiPump.Install()
     Dim oClient As cTestRcp = ListenAndConnect(0)
     Dim oServer As cTestRcp = m_loCandidates(0)
     Dim abyKey() As Byte = Enumerable.Range(0, 33).Select(Function(i) CByte(i)).ToArray
@@ -241,6 +248,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_AesWithAnotherKey_FailsWithANetworkError()
+    UiPump.Install()
     Dim oClient As cTestRcp = ListenAndConnect(0)
     Dim oServer As cTestRcp = m_loCandidates(0)
     oClient.Tcp.ActivateAes({1, 2, 3})
@@ -253,6 +261,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Udp_SendsAndReceives()
+    UiPump.Install()
     Using oPeer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
       Dim iPeerPort As Integer = CType(oPeer.Client.LocalEndPoint, IPEndPoint).Port
       Dim oUdp As ctlUdpSock = UdpMgr.Connect("127.0.0.1", CStr(iPeerPort), "Test")
@@ -279,6 +288,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Vimacc_LogsInWithChallenge_SendsACommand_AndLogsOut()
+    UiPump.Install()
     Dim oServer As New VimaccServer.cVimaccServer("127.0.0.1", 0, "user", "secret")
     Dim oClient As New cVimaccTestClient
     m_loDispose.Add(oClient)
@@ -299,6 +309,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Vimacc_AResponseThatDoesNotComeInTime_EndsTheConnection()
+    UiPump.Install()
     Dim oServer As New VimaccServer.cVimaccServer("127.0.0.1", 0, "user", "secret")
     Dim oClient As New cVimaccTestClient
     m_loDispose.Add(oClient)
@@ -316,6 +327,7 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Vimacc_ParserReportsSyntaxErrors_AndKeepsTheValidParams()
+    UiPump.Install()
     Using oClient As New cVimaccTestClient
       Dim sError As String = Nothing
       Dim dic As Dictionary(Of String, String) = oClient.MideVia_DeEscapingVimaccParams("rsp=x;a=1;a=2", sError)

@@ -4,7 +4,10 @@
 
 Public Module UiPump
    ''' <summary>
-   ''' Makes the calling thread a UI thread: objects created after this call post their events to it.
+   ''' Makes the calling thread a UI thread: objects created after this call post their events to it. Called first in
+   ''' each test that makes such objects too: xunit runs a test method under a context of its own, which after the test
+   ''' waits for every event posted through it while nothing pumps the thread's messages any more, so one still on its
+   ''' way would stop the run.
    ''' </summary>
    Public Sub Install()
       If Not TypeOf SynchronizationContext.Current Is WindowsFormsSynchronizationContext Then
