@@ -195,10 +195,6 @@ Public Class ClientTests
           End Sub)
    End Sub
 
-   ''' <summary>
-   ''' SelbeRel tells the suite's version; the version the client has taken from the login is set back to an older one,
-   ''' and the login is taken again.
-   ''' </summary>
    <Fact>
    Public Sub Connect_WithoutAHost_ShowsTheReason()
       Run(Sub()
@@ -210,6 +206,10 @@ Public Class ClientTests
           End Sub)
    End Sub
 
+   ''' <summary>
+   ''' SelbeRel tells the suite's version; the version the client has taken from the login is set back to an older one,
+   ''' and the login is taken again.
+   ''' </summary>
    <Fact>
    Public Sub Connect_WarnsOfAServerOlderThanTheMinimumVersion()
       Run(Sub()

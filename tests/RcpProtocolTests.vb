@@ -68,8 +68,7 @@ Public Class RcpProtocolTests
    End Sub
 
    ''' <summary>
-   ''' Called first in each test: xunit runs the test under a context of its own that waits, after the test, for
-   ''' every event posted to it; the objects of the test post to the UI thread directly.
+   ''' Called first in each test, so that the test's objects post to the UI thread (see UiPump.Install).
    ''' </summary>
    Private Function Connect(Optional sKey As String = cnstKey, Optional sPwd As String = cnstPwd, Optional bEncrypt As Boolean = False) As cTestRcpClient
       UiPump.Install()

@@ -216,7 +216,6 @@ Public Class TelveRenTests
 
   <Fact>
   Public Sub Tcp_ListenOnAPortInUse_GivesNothing()
-    UiPump.Install()
     Dim oListener As New TcpListener(IPAddress.Loopback, 0)
     oListener.Start()
     Try
