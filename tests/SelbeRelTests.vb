@@ -223,6 +223,20 @@ Public Class SelbeRelTests
    End Sub
 
    <Fact>
+   Public Sub AddressPickedFromTheList_StopsTheListening_AndIsKept()
+      Run(Sub()
+             Assert.Equal(Color.Lime, frm.cbListenForClients.BackColor)
+             frm.comboIpAddress.SelectedIndex = frm.comboIpAddress.Items.IndexOf("0.0.0.0")
+             Assert.Equal(SystemColors.Control, frm.cbListenForClients.BackColor)
+             Assert.False(IsListening(iPort))
+             Assert.Contains("BindToThisIpa=0.0.0.0", IO.File.ReadAllLines(IO.Path.ChangeExtension(Application.ExecutablePath, "cfg")))
+             frm.comboIpAddress.SelectedIndex = frm.comboIpAddress.Items.IndexOf("127.0.0.1")
+             frm.cbListenForClients.PerformClick()
+             Assert.True(IsListening(iPort))
+          End Sub)
+   End Sub
+
+   <Fact>
    Public Sub Client_LogsIn_AndShowsInTheClientTable_WithDetailsAndStatus()
       Run(Sub()
              Dim oClnt As cTestRcpClient = Login("uuid-login", "Client Login")
