@@ -299,6 +299,46 @@ Public Class ClientTests
           End Sub)
    End Sub
 
+   ''' <summary>
+   ''' A server whose "connect OK" reaches the data link in three packets, split before the line's end: the client's data
+   ''' link and the library's both take the target and the bytes after the reply.
+   ''' </summary>
+   <Fact>
+   Public Sub DataLink_TakesAReplySplitBeforeItsLineEnd()
+      Run(Sub()
+             Dim oListener As New TcpListener(IPAddress.Loopback, 0)
+             oListener.Start()
+             m_loDispose.Add(oListener.Server)
+             Call New Threading.Thread(Sub()
+                                          Try
+                                             Do
+                                                Using oTcp As TcpClient = oListener.AcceptTcpClient()
+                                                   oTcp.GetStream.Read(New Byte(255) {}, 0, 256)
+                                                   For Each sPart As String In {"connect OK, tar", "get=10.9", ".8.7:8080" & vbCrLf & "data"}
+                                                      oTcp.GetStream.Write(Text.Encoding.Default.GetBytes(sPart), 0, sPart.Length)
+                                                      Threading.Thread.Sleep(300)
+                                                   Next
+                                                End Using
+                                             Loop
+                                          Catch ex As Exception
+                                          End Try
+                                       End Sub) With {.IsBackground = True}.Start()
+             Dim sPort As String = CStr(CType(oListener.LocalEndpoint, IPEndPoint).Port)
+             Dim losGot As New List(Of String)
+             Dim oClntData As New cRcpClntData
+             AddHandler oClntData.evTargetParamsReceived, Sub(o, sHost, sParam) losGot.Add(sHost & ":" & sParam)
+             AddHandler oClntData.evDataReceivedFromServer, Sub(o, aby) losGot.Add(Text.Encoding.Default.GetString(aby))
+             oClntData.Connect("127.0.0.1", sPort, 1)
+             Assert.True(UiPump.WaitFor(Function() losGot.Count = 2))
+             Dim oLibData As New BelriTecTcp_Client.cRcpClntData
+             AddHandler oLibData.evTargetParamsReceived, Sub(o, sHost, sParam) losGot.Add(sHost & ":" & sParam)
+             AddHandler oLibData.evDataReceivedFromServer, Sub(o, aby) losGot.Add(Text.Encoding.Default.GetString(aby))
+             oLibData.Connect("127.0.0.1", sPort, 2)
+             Assert.True(UiPump.WaitFor(Function() losGot.Count = 4))
+             Assert.Equal({"10.9.8.7:8080", "data", "10.9.8.7:8080", "data"}, losGot)
+          End Sub)
+   End Sub
+
    <Fact>
    Public Sub DataConnectionTable_ShowsAndClosesTheConnections()
       Run(Sub()

@@ -174,10 +174,14 @@ Public Class cRcpClntData
 
 
         Static bConnected As Boolean = False
+        Static abyReplyStart As Byte() = {}
         If Not bConnected Then
+            'bytes without line end wait for the next packet, so a reply split across packets is read whole
+            abyData = abyReplyStart.Concat(abyData).ToArray()
             Dim s As String = Encoding.Default.GetString(abyData)
-            If s.StartsWith("connect OK, target=") Then
-                Dim i As Integer = InStr(s, Chr(13) & Chr(10))
+            Dim i As Integer = InStr(s, Chr(13) & Chr(10))
+            abyReplyStart = If(i = 0, abyData, {})
+            If i > 0 AndAlso s.StartsWith("connect OK, target=") Then
                 s = s.Substring(0, i - 1)
                 Dim parts = Split(s.Substring("connect OK, target=".Length), ":")
                 If parts.Length = 2 Then

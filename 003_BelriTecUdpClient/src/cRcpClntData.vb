@@ -181,12 +181,15 @@ Public Class cRcpClntData
         ' arrives, packets that do not start with it are dropped. After that, every packet is
         ' passed through unchanged.
         Static bIsDataTransmitter As Boolean = False
+        Static abyReplyStart As Byte() = {}
         If Not bIsDataTransmitter Then
+            ' Bytes without CrLf yet wait in abyReplyStart, so a reply split across packets is read whole.
+            abyData = abyReplyStart.Concat(abyData).ToArray
             Dim sRcv As String = System.Text.Encoding.Default.GetString(abyData)
-            If sRcv.StartsWith("connect OK, target=") Then
-                ' The reply line must end with CrLf inside this same packet. InStr is 1-based, so
-                ' iPos - 1 is the length of the line without CrLf.
-                Dim iPos As Integer = InStr(sRcv, ControlChars.CrLf)
+            ' InStr is 1-based, so iPos - 1 is the length of the line without CrLf.
+            Dim iPos As Integer = InStr(sRcv, ControlChars.CrLf)
+            abyReplyStart = If(iPos = 0, abyData, {})
+            If iPos > 0 AndAlso sRcv.StartsWith("connect OK, target=") Then
                 sRcv = sRcv.Substring(0, iPos - 1)
                 Dim asTarget() As String = Split(sRcv.Substring("connect OK, target=".Length), ":")
                 ' Only exactly "host:param" is accepted. Any other shape leaves the flag False, so
