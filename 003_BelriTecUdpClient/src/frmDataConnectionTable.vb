@@ -197,12 +197,12 @@ Public Class frmDataConnectionTable
     Private Sub dgv_CellFormatting(ByVal sender As Object, ByVal e As DataGridViewCellFormattingEventArgs) Handles dgv.CellFormatting
         If (e.RowIndex >= 0) Then
             If (e.Value Is Nothing) Then Exit Sub
-            ' Only the Duration cell is reformatted. TimeSpan.Hours wraps at 24, so days are
-            ' dropped: 1 day 2 h 3 min 4 s shows as "02:03:04".
+            ' Only the Duration cell is reformatted. Hours are total hours and do not wrap at 24:
+            ' 1 day 2 h 3 min 4 s shows as "26:03:04".
             If (e.ColumnIndex <> eCols.Duration) Then Exit Sub
             Dim oTimeSpan As TimeSpan
             oTimeSpan = e.Value
-            e.Value = oTimeSpan.Hours.ToString("00") & ":" & oTimeSpan.Minutes.ToString("00") & ":" & oTimeSpan.Seconds.ToString("00")
+            e.Value = Math.Floor(oTimeSpan.TotalHours).ToString("00") & ":" & oTimeSpan.Minutes.ToString("00") & ":" & oTimeSpan.Seconds.ToString("00")
         End If
     End Sub
     Private Sub dgv_evPaintBackground(ByVal graphics As System.Drawing.Graphics, ByVal clipBounds As System.Drawing.Rectangle, ByVal gridBounds As System.Drawing.Rectangle) Handles dgv.evPaintBackground
@@ -210,9 +210,9 @@ Public Class frmDataConnectionTable
         ' The caption is drawn 26 pixels above the grid's bottom edge.
         iBottom = gridBounds.Height - 26
 
-        Dim oFont As New System.Drawing.Font("Arial", 10)
-        Dim oBrush As New System.Drawing.SolidBrush(Color.Black)
-        graphics.DrawString(MultiLang_Text(55, "Diese Tabelle zeigt detaillierte Informationen zu allen aktuellen Datenverbindungen") & ": Data Connections (DC)", oFont, oBrush, New Point(10, iBottom))
+        Using oFont As New System.Drawing.Font("Arial", 10), oBrush As New System.Drawing.SolidBrush(Color.Black)
+            graphics.DrawString(MultiLang_Text(55, "Diese Tabelle zeigt detaillierte Informationen zu allen aktuellen Datenverbindungen") & ": Data Connections (DC)", oFont, oBrush, New Point(10, iBottom))
+        End Using
     End Sub
 
 

@@ -185,7 +185,7 @@ Public Class frmDataLogger
             If row.Cells(6).Selected Then
                 Dim aby() As Byte = row.Cells(CInt(eDataLoggerCols.DLC_RawData)).Value
                 If aby IsNot Nothing AndAlso aby.Length Then
-                    Dim s As String = System.Text.Encoding.Default.GetString(aby)
+                    Dim s As String = encselLog.Encoding.GetString(aby)
                     s = s.Replace(vbNullChar, "")
                     sb.Append(s)
                 End If
@@ -224,7 +224,7 @@ Public Class frmDataLogger
                 Dim sError As String = ""
                 MideVia_FileWrite(aby, tbFileName.Text, True, True, System.IO.FileMode.Append, sError)
                 If Len(sError) Then
-                    tbFileName.Text = sError
+                    dgv.Rows.Add(Now.ToString("HH:mm:ss.FFF"), "", "", "", "", "Error writing " & tbFileName.Text, sError, New Byte() {})
                     tbFileName.BackColor = Color.Red
                 End If
             End If
