@@ -266,10 +266,10 @@ Public Class cRcpSvrCtrl
                        vbTab & "clientuuid=" & sClientUuid & vbTab & "serveripa_local=" & frmMain.comboIpAddress.Text & _
                        vbTab & "serverport=" & iServerPort & vbTab & "targetport=" & iTargetPort & vbTab & "targetipa=" & sTargetIpa
                     Dim bResult As Boolean = False
-                    If iServerPort < 1 OrElse iServerPort > 65525 Then
+                    If iServerPort < 1 OrElse iServerPort > 65535 Then
                         'invalid server-port
                         sConnCmt &= vbTab & "result=failed" & vbTab & "cmt=invalid server port " & sServerPort
-                    ElseIf iTargetPort < 1 OrElse iTargetPort > 65525 Then
+                    ElseIf iTargetPort < 1 OrElse iTargetPort > 65535 Then
                         'invalid target-port
                         sConnCmt &= vbTab & "result=failed" & vbTab & "cmt=invalid target port " & sTargetPort
                     Else

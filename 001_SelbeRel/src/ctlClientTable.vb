@@ -246,9 +246,9 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
     Private Sub Me_evPaintBackground(graphics As Graphics, clipBounds As Rectangle, gridBounds As Rectangle) Handles MyBase.evPaintBackground
         ' The caption is drawn 26 px above the bottom of the grid area.
         Dim iH As Integer = gridBounds.Height - 26
-        Dim oFont As New Font("Arial", 10)
-        Dim oBrush As New SolidBrush(Color.Black)
-        graphics.DrawString(MultiLang_Text(53, "Diese Tabelle zeigt detaillierte Informationen zu allen Verbindungen zu BelriTec-Clients") & ": Client Control Connections (CC)", oFont, oBrush, New Point(10, iH))
+        Using oFont As New Font("Arial", 10), oBrush As New SolidBrush(Color.Black)
+            graphics.DrawString(MultiLang_Text(53, "Diese Tabelle zeigt detaillierte Informationen zu allen Verbindungen zu BelriTec-Clients") & ": Client Control Connections (CC)", oFont, oBrush, New Point(10, iH))
+        End Using
     End Sub
 
     ''' <summary>
@@ -266,7 +266,7 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
                 ' change.
                 If oRow.Cells(eCols.Duration).Style.BackColor <> Color.Red AndAlso oRow.Cells(eCols.ConnectionStatus).Style.BackColor = Color.Red AndAlso ts > frmMain.TimeSpanFaultTimeout Then
                     oRow.Cells(eCols.Duration).Style.BackColor = Color.Red
-                    MideVia_CreateAlarmFile(frmConfig.tbTargetDirForStatusMsgFiles.Text, MideVia_ValueToStringSafe(oRow.Cells(eCols.ConnectionStatus)) & " for more than " & ts.Minutes & " minutes from client " & MideVia_ValueToStringSafe(oRow.Cells(eCols.ClientName)) & " to BelriTec-Server " & System.Environment.MachineName)
+                    MideVia_CreateAlarmFile(frmConfig.tbTargetDirForStatusMsgFiles.Text, MideVia_ValueToStringSafe(oRow.Cells(eCols.ConnectionStatus)) & " for more than " & Math.Floor(ts.TotalMinutes) & " minutes from client " & MideVia_ValueToStringSafe(oRow.Cells(eCols.ClientName)) & " to BelriTec-Server " & System.Environment.MachineName)
                 End If
             Next
         End If

@@ -293,9 +293,9 @@ Public Class ctlDataConnectionTable
 
         If e.ColumnIndex = eCols.Duration Then
             Dim oTimeSpan As TimeSpan = e.Value
-            ' Only hours, minutes and seconds are shown. For example, 3725 seconds shows as
-            ' 01:02:05.
-            e.Value = oTimeSpan.Hours.ToString("00") & ":" & oTimeSpan.Minutes.ToString("00") & ":" & oTimeSpan.Seconds.ToString("00")
+            ' Only hours, minutes and seconds are shown, hours not wrapping at 24. For example,
+            ' 3725 seconds shows as 01:02:05.
+            e.Value = Math.Floor(oTimeSpan.TotalHours).ToString("00") & ":" & oTimeSpan.Minutes.ToString("00") & ":" & oTimeSpan.Seconds.ToString("00")
         End If
 
 
@@ -305,9 +305,9 @@ Public Class ctlDataConnectionTable
 
         ' The text sits 26 pixels above the bottom of the grid area.
         Dim y As Integer = gridBounds.Height - 26
-        Dim fnt As New Font("Arial", 10)
-        Dim Sbrush As SolidBrush = New SolidBrush(Color.Black)
-        graphics.DrawString(MultiLang_Text(55, "Diese Tabelle zeigt detaillierte Informationen zu allen aktuellen Datenverbindungen") & ": Data Connections (DC)", fnt, Sbrush, New Point(10, y))
+        Using fnt As New Font("Arial", 10), Sbrush As SolidBrush = New SolidBrush(Color.Black)
+            graphics.DrawString(MultiLang_Text(55, "Diese Tabelle zeigt detaillierte Informationen zu allen aktuellen Datenverbindungen") & ": Data Connections (DC)", fnt, Sbrush, New Point(10, y))
+        End Using
 
     End Sub
 

@@ -140,9 +140,9 @@ Public Class ctlForwardJobTable : Inherits MellaVik.cAccDataGridView
     Private Sub Me_evPaintBackground(graphics As Graphics, clipBounds As Rectangle, gridBounds As Rectangle) Handles MyBase.evPaintBackground
         ' The caption is drawn 26 px above the bottom of the grid area.
         Dim iH As Integer = gridBounds.Height - 26
-        Dim oFont As New Font("Arial", 10)
-        Dim oBrush As New SolidBrush(Color.Black)
-        graphics.DrawString(MultiLang_Text(54, "Diese Tabelle zeigt detaillierte Informationen zu allen Weiterleitungs-Aufträgen") & ": Forward Jobs (FJ)", oFont, oBrush, New Point(10, iH))
+        Using oFont As New Font("Arial", 10), oBrush As New SolidBrush(Color.Black)
+            graphics.DrawString(MultiLang_Text(54, "Diese Tabelle zeigt detaillierte Informationen zu allen Weiterleitungs-Aufträgen") & ": Forward Jobs (FJ)", oFont, oBrush, New Point(10, iH))
+        End Using
     End Sub
 
 End Class

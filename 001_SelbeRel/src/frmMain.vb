@@ -318,7 +318,7 @@ Partial Public Class frmMain
             comboIpAddress.BackColor = SystemColors.Window
         End If
         Dim iListenToClientPort As Int32 = MellaVik.MellaVik.MideVia_String2Int32(tbClientListenPort.Text)
-        If iListenToClientPort < 1 OrElse iListenToClientPort > 65525 Then
+        If iListenToClientPort < 1 OrElse iListenToClientPort > 65535 Then
             sErrMsg = "Invalid port '" & tbClientListenPort.Text & "' configured as listen port"
             ToolTip1.SetToolTip(cbListenForClients, sErrMsg)
             cbListenForClients.BackColor = Color.Red

@@ -45,7 +45,12 @@ Public Class frmMainBase
 #End Region
 
   Private Sub frmMainBase_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-    Dim oHostAddresses As IPAddress() = Dns.GetHostAddresses(Dns.GetHostName())
+    Dim oHostAddresses As IPAddress()
+    Try
+      oHostAddresses = Dns.GetHostAddresses(Dns.GetHostName())
+    Catch ex As Exception
+      oHostAddresses = {}
+    End Try
     For x As Integer = 0 To oHostAddresses.Length - 1
       ' Only IPv4 addresses are listed, joined by commas.
       If oHostAddresses(x).AddressFamily = AddressFamily.InterNetwork Then
