@@ -198,19 +198,22 @@ Public Class cTargetNetTcp
         Else
             b = True
             Dim aby As Byte() = Nothing
-            ' Drains until empty, including chunks enqueued from other threads during the loop. A
-            ' rejected chunk is logged and not put back; later chunks are still tried.
-            While m_qData.TryDequeue(aby)
-                If TcpSend(aby) Then
-                    ' Only accepted chunks count. Accepted chunks of 10 and 5 bytes add 15 here
-                    ' and to the monitor.
-                    m_i64BytesReceived += aby.Length
-                    frmSystemMonitor.DataBytesReceived(Me, aby.Length)
-                Else
-                    b = False
-                    MideVia_Msg(Me, MSGLEVEL.eDebug, InstanceName, "Cannot send " & aby.Length & " bytes to local application", "", Nothing, "", "", MSG_ACCEPTSTAT.eNotCriticalStop, True, True)
-                End If
-            End While
+            ' Drains until empty, including chunks enqueued from other threads during the loop. One
+            ' drain at a time, so chunks leave in order. A rejected chunk is logged and not put back;
+            ' later chunks are still tried.
+            SyncLock m_qData
+                While m_qData.TryDequeue(aby)
+                    If TcpSend(aby) Then
+                        ' Only accepted chunks count. Accepted chunks of 10 and 5 bytes add 15 here
+                        ' and to the monitor.
+                        m_i64BytesReceived += aby.Length
+                        frmSystemMonitor.DataBytesReceived(Me, aby.Length)
+                    Else
+                        b = False
+                        MideVia_Msg(Me, MSGLEVEL.eDebug, InstanceName, "Cannot send " & aby.Length & " bytes to local application", "", Nothing, "", "", MSG_ACCEPTSTAT.eNotCriticalStop, True, True)
+                    End If
+                End While
+            End SyncLock
         End If
         Return b
     End Function

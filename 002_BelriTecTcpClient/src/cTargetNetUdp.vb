@@ -60,6 +60,8 @@ Public Class cTargetNetUdp
         m_sUdpPort = Nothing
         If Me.m_oUdpSock IsNot Nothing Then
             Me.m_oUdpSock.StopUdp()
+            ' As with the TCP target, a disposed target tells no one.
+            If Not IsDisposed Then RaiseEvent ITargetNet_evClosed(Me)
         End If
         Return True
     End Function
