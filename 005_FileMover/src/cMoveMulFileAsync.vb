@@ -53,6 +53,7 @@ Public Class cMoveMulFileAsync
 
 ErrorHandler:
 		Dim sErr As String = Err.Description
+		MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_DoWork: " & sErr, 3)
 		Resume Next
 	End Sub
 
