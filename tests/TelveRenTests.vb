@@ -276,6 +276,25 @@ Public Class TelveRenTests
     End Using
   End Sub
 
+  ''' <summary>
+  ''' A pick hides the window; activated again, it stays open and keeps the pick.
+  ''' </summary>
+  <Fact>
+  Public Sub NetworkAdapters_APickHidesTheWindow_WhichShownAgainKeepsIt()
+    UiPump.Install()
+    Using oForm As New frmNetworkAdapters
+      oForm.Show()
+      UiPump.Pump(50)
+      Dim sIp As String = oForm.GetList().First
+      oForm.lbNetworkAdapter.SelectedItem = sIp
+      Assert.False(oForm.Visible)
+      oForm.Show()
+      GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oForm, {EventArgs.Empty})
+      Assert.True(oForm.Visible)
+      Assert.Equal(sIp, oForm.GetSelectedIp)
+    End Using
+  End Sub
+
   <Fact>
   Public Sub NetworkError_RcpParamsAndNewFromStringList_AreInverse()
     Dim oError As New cNetworkError(New MellaVik.cStringList("networkerror" & vbTab & "networkerrorcaller=Data[1]" & vbTab & "networkerror=refused" & vbTab & "x", vbTab))

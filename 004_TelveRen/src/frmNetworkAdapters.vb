@@ -43,8 +43,8 @@ Public Class frmNetworkAdapters
     ''' <returns>Ausgewählte IP-Adresse.</returns>
     Public Function GetSelectedIp() As String
 
-        ' Returns Nothing when no address is selected. This also happens after every activation,
-        ' because the list is cleared and refilled there, which drops any earlier selection.
+        ' Returns Nothing when no address is selected. An address that the refill at each
+        ' activation no longer lists is dropped from the selection.
         Return lbNetworkAdapter.SelectedItem?.ToString
 
     End Function
@@ -83,7 +83,10 @@ Public Class frmNetworkAdapters
     ''' Aktualisiert die Liste der Netzwerkadapter.
     ''' </summary>
     Private Sub UpdateAdapterList()
-        
+        ' The refill keeps the selection and is no pick, so it does not hide the window.
+        Dim sSelectedIp As String = GetSelectedIp()
+        RemoveHandler lbNetworkAdapter.SelectedIndexChanged, AddressOf lbNetworkAdapter_SelectedIndexChanged
+
         'ListBox leeren
         lbNetworkAdapter.Items.Clear()
 
@@ -96,6 +99,8 @@ Public Class frmNetworkAdapters
             If Ip.AddressFamily = AddressFamily.InterNetwork Then lbNetworkAdapter.Items.Add(Ip.ToString)
         Next
 
+        lbNetworkAdapter.SelectedItem = sSelectedIp
+        AddHandler lbNetworkAdapter.SelectedIndexChanged, AddressOf lbNetworkAdapter_SelectedIndexChanged
     End Sub
 
 
