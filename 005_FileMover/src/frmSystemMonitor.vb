@@ -28,12 +28,12 @@ Public Class frmSystemMonitor
 		m_i64FilesDeleted += i64Files
 	End Sub
 
-	Private Sub frmRessourceMonitor_Load(sender As Object, e As EventArgs) Handles Me.Load
+	Private Sub frmSystemMonitor_Load(sender As Object, e As EventArgs) Handles Me.Load
 		' The text is refreshed once per minute, so the counters can be up to 60 seconds old.
 		MellaVik.TimerMgr.Subscribe(CType(Me, MellaVik.ITimer), MellaVik.frmTimerMgr.TIMER_TYPE.TT_Timer60Seconds, MellaVik.frmTimerMgr.eTimerEventsDependingOnAppStatus.TE_DependsOnAppStatus)
 	End Sub
 
-	Private Sub frmRessourceMonitor_evTimer(eTimerType As MellaVik.frmTimerMgr.TIMER_TYPE, dblTimerValue As Double) Handles Me.evTimer
+	Private Sub frmSystemMonitor_evTimer(eTimerType As MellaVik.frmTimerMgr.TIMER_TYPE, dblTimerValue As Double) Handles Me.evTimer
 		' 64 timer triggers per second count as 100%, so 32 show as 50%. Memory is divided twice
 		' by 1024: 5,242,880 bytes shows as 5 MB.
 		rtb.Text = "Elapsed operating time: " & MellaVik.DAT_GetElapsedOperatingTime & " hh:mm" &
