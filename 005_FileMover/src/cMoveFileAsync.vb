@@ -75,7 +75,7 @@ Public Class cMoveFileAsync
 	End Property
 
 
-#Region "Mpfa callbaxks"
+#Region "Mpfa callbacks"
 	Private Sub m_oMpfa_evMpfaCopy(sFilePathSrc As String, sFilePathDst As String, lEno As Integer, sErrMsg As String, sUsrData As String) Handles m_oMpfa.evMpfaCopy
 		' Callbacks that arrive while the application is not running are ignored, so the counters
 		' stay and no delete starts.
