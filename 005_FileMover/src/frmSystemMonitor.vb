@@ -30,7 +30,7 @@ Public Class frmSystemMonitor
 
 	Private Sub frmSystemMonitor_Load(sender As Object, e As EventArgs) Handles Me.Load
 		' The text is refreshed once per minute, so the counters can be up to 60 seconds old.
-		MellaVik.TimerMgr.Subscribe(CType(Me, MellaVik.ITimer), MellaVik.frmTimerMgr.TIMER_TYPE.TT_Timer60Seconds, MellaVik.frmTimerMgr.eTimerEventsDependingOnAppStatus.TE_DependsOnAppStatus)
+		MellaVik.TimerMgr.Subscribe(Me, MellaVik.frmTimerMgr.TIMER_TYPE.TT_Timer60Seconds, MellaVik.frmTimerMgr.eTimerEventsDependingOnAppStatus.TE_DependsOnAppStatus)
 	End Sub
 
 	Private Sub frmSystemMonitor_evTimer(eTimerType As MellaVik.frmTimerMgr.TIMER_TYPE, dblTimerValue As Double) Handles Me.evTimer
