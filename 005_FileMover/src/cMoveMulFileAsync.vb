@@ -52,8 +52,7 @@ Public Class cMoveMulFileAsync
 		Exit Sub
 
 ErrorHandler:
-		Dim sErr As String = Err.Description
-		MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_DoWork: " & sErr, 3)
+		MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_DoWork: " & Err.Description, 3)
 		Resume Next
 	End Sub
 
