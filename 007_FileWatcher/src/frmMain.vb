@@ -149,7 +149,7 @@ Public Class frmMain
    ''' A change on disk only refreshes the view. The write permission set by evContentValid is left
    ''' as it is.
    ''' </summary>
-   Private Sub m_oFileWatcher_evNewFileContent(sender As AccFileMgr.cActiveFile) Handles m_oFileWatcher.evFileChanged
+   Private Sub m_oFileWatcher_evFileChanged(sender As AccFileMgr.cActiveFile) Handles m_oFileWatcher.evFileChanged
       m_bDisableGuiEvents = True
       tbFileContent.Text = m_oFileWatcher.FileContent
       m_bDisableGuiEvents = False
