@@ -77,8 +77,8 @@ Public Class frmMain
       tbKey.BackColor = SystemColors.Window
       ' The key is checked only in AES mode. Red means the text converts to no bytes.
       If rbAes.Checked AndAlso Len(tbKey.Text) Then
-         Dim Base As Byte() = MellaVik.MellaVik.MideVia_String2ByteArray(tbKey.Text)
-         tbKey.BackColor = If(Base Is Nothing OrElse Base.Length = 0, Color.Red, Color.Lime)
+         Dim abyKey As Byte() = MellaVik.MellaVik.MideVia_String2ByteArray(tbKey.Text)
+         tbKey.BackColor = If(abyKey Is Nothing OrElse abyKey.Length = 0, Color.Red, Color.Lime)
       End If
    End Sub
    Private Sub tbKey_KeyUp(Sender As Object, e As KeyEventArgs) Handles tbKey.KeyUp
