@@ -56,7 +56,7 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
 
     'registrieren beim Timer, aber noch nicht starten
     '------------------------------------------------
-    Const NPLCLNTBASE_TIMER As frmTimerMgr.TIMER_TYPE = frmTimerMgr.TIMER_TYPE.TIMER_100_MSEC
+    Const VIMACCCLNTBASE_TIMER As frmTimerMgr.TIMER_TYPE = frmTimerMgr.TIMER_TYPE.TIMER_100_MSEC
 
     m_iMyStatusIdx = p_losStatus.Count
     p_losStatus.Add("")
@@ -65,10 +65,10 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
     AddHandler evNetworkError, AddressOf EventhandlerNetworkError
     AddHandler evTcpClosed, AddressOf EventhandlerTcpClosed
     AddHandler evDispose, AddressOf EventhandlerDispose
-    Call TimerMgr.Subscribe(Me, NPLCLNTBASE_TIMER)
+    Call TimerMgr.Subscribe(Me, VIMACCCLNTBASE_TIMER)
   End Sub
 
-  Private Sub cRcpClntNplBase_evDispose() Handles Me.evDispose
+  Private Sub cRcpClntVimaccBase_evDispose() Handles Me.evDispose
     RemoveHandler evTcpConnected, AddressOf EventhandlerTcpConnected
     RemoveHandler evTcpIncomingData, AddressOf EventhandlerTcpIncomingData
     RemoveHandler evNetworkError, AddressOf EventhandlerNetworkError
