@@ -154,7 +154,7 @@ Public Class cRcpClntNplBase : Inherits cRcpBase
     Dim i64Now As Long = DateAndTimeLib.DAT_GetCurrentSecond()
     If m_i64SecTimeout AndAlso i64Now > m_i64SecTimeout Then
       If m_eConStat <> eConStat.CONSTAT_LOGOUT Then
-        MideVia_Msg(Me, MSGLEVEL.MSGWARN, p_sLocalRcpEndpoint, f_ml.GetText(142, "Timeout bei Verbindung zu '%0' im Zustand %1 nach Absenden von '%2'", RemoteRcpEndpointDescription, m_eConStat.ToString, m_sLastSentCmd), f_ml.GetText(122, "Bitte prüfen Sie die Netzwerkverbindungen"), Nothing, "", "RcpErr_" & p_sRcpName & "_Timeout", CType(4, MSG_ACCEPTSTAT), True, False)
+        MideVia_Msg(Me, MSGLEVEL.MSGWARN, p_sLocalRcpEndpoint, f_ml.GetText(142, "Timeout bei Verbindung zu '%0' im Zustand %1 nach Absenden von '%2'", RemoteRcpEndpointDescription, m_eConStat.ToString, m_sLastSentCmd), f_ml.GetText(122, "Bitte prüfen Sie die Netzwerkverbindungen"), Nothing, "", "RcpErr_" & p_sRcpName & "_Timeout", MSG_ACCEPTSTAT.masLogOnly, True, False)
       End If
       CloseConnection(DISCONNECTREASON.DCR_CMDTIMEOUT, "Timeout in state " & m_eConStat.ToString & " after sending '" & m_sLastSentCmd & "'", True)
     ElseIf m_eConStat = eConStat.CONSTAT_AUTHVALID AndAlso m_i64ServerIdleTimeout > 0 AndAlso i64Now - m_i64LastSentSec >= Math.Max(1, m_i64ServerIdleTimeout \ 3) Then
@@ -227,7 +227,7 @@ Public Class cRcpClntNplBase : Inherits cRcpBase
       MideVia_Msg(Me, MSGLEVEL.MSGSEVERE, Me.GetType.ToString & ".cRcpClntNplBase.m_oDefragLines_evLineComplete", ex.ToString, "?", Nothing,
                   "Remote endpoint: " & RemoteRcpEndpointDescription & vbLf & "Connection index: " & TcpIndex & vbLf &
                   "Connection status: " & m_eConStat.ToString & vbLf & "Received RCP line: " & MideVia_Escaping(sLine),
-                  "RcpErr_ExceptionLineComplete", CType(4, MSG_ACCEPTSTAT), True, True)
+                  "RcpErr_ExceptionLineComplete", MSG_ACCEPTSTAT.masLogOnly, True, True)
     End Try
     cObjectMgr.DisposeObj(oParams)
   End Sub

@@ -171,7 +171,7 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
               Case eConStat.CONSTAT_LOGOUT
               ' no msg is give, CloseConnection will end cause disconnect is not requested anymore
               Case Else
-                Call MideVia_Msg(Me, MSGLEVEL.MSGWARN, p_sLocalRcpEndpoint, f_ml.GetText(142, "Timeout bei Verbindung zu '%0' im Zustand %1 nach Absenden von '%2'", RemoteRcpEndpointDescription, m_eConStat.ToString, m_sLastSentCmd), f_ml.GetText(122, "Bitte prüfen Sie die Netzwerkverbindungen"), Nothing, "", "RcpErr_" & p_sRcpName & "_Timeout", CType(4, MSG_ACCEPTSTAT), True, False)
+                Call MideVia_Msg(Me, MSGLEVEL.MSGWARN, p_sLocalRcpEndpoint, f_ml.GetText(142, "Timeout bei Verbindung zu '%0' im Zustand %1 nach Absenden von '%2'", RemoteRcpEndpointDescription, m_eConStat.ToString, m_sLastSentCmd), f_ml.GetText(122, "Bitte prüfen Sie die Netzwerkverbindungen"), Nothing, "", "RcpErr_" & p_sRcpName & "_Timeout", MSG_ACCEPTSTAT.masLogOnly, True, False)
             End Select
             Call CloseConnection(DISCONNECTREASON.DCR_CMDTIMEOUT, "Timeout in state " & m_eConStat.ToString & " after sending '" & m_sLastSentCmd & "'", True)
           End If
@@ -277,7 +277,7 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
                                     & "Connection index: " & TcpIndex & vbLf _
                                     & "Connection status: " & m_eConStat.ToString & vbLf _
                                     & "Received RCP line: " & MideVia_Escaping(sLine) _
-                     , "RcpErr_ExceptionLineComplete", CType(4, MSG_ACCEPTSTAT), True, True)
+                     , "RcpErr_ExceptionLineComplete", MSG_ACCEPTSTAT.masLogOnly, True, True)
     End Try
   End Sub
 

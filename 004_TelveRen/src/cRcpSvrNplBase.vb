@@ -237,7 +237,7 @@ Public Class cRcpSvrNplBase : Inherits cRcpBase
     Catch ex As Exception
       MideVia_Msg(Me, MSGLEVEL.MSGSEVERE, Me.GetType.ToString & ".cRcpSvrNplBase.m_oDefragLines_evLineComplete", ex.ToString, "?", Nothing,
                   "Remote endpoint: " & RemoteRcpEndpointDescription & vbLf & "Connection index: " & TcpIndex & vbLf & "Received RCP line: " & MideVia_Escaping(sLine),
-                  "RcpErr_ExceptionLineComplete", CType(4, MSG_ACCEPTSTAT), True, True)
+                  "RcpErr_ExceptionLineComplete", MSG_ACCEPTSTAT.masLogOnly, True, True)
     End Try
     cObjectMgr.DisposeObj(oParams)
   End Sub
