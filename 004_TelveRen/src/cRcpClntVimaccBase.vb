@@ -199,7 +199,7 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
   Private Sub EventhandlerNetworkError(Sender As Object, oNetworkError As cNetworkError)
     If IsDisposed() Then Exit Sub
 
-    oNetworkError.ThisErrorWasHandledBy(CType(Me, Object))
+    oNetworkError.ThisErrorWasHandledBy(Me)
     ErrorHandler(DISCONNECTREASON.DCR_TCPERROR, oNetworkError.Caller, oNetworkError.ErrorDescription)
   End Sub
 
