@@ -161,7 +161,6 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
 #Region "evTimer - Timeout"
 
   Private Sub Me_evTimer(eTimerType As frmTimerMgr.TIMER_TYPE, dblTimerValue As Double) Handles Me.evTimer
-    Static bIsActive As Boolean = False
 
     Select Case eTimerType
       Case frmTimerMgr.TIMER_TYPE.TIMER_100_MSEC
