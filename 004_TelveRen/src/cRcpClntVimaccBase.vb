@@ -113,9 +113,7 @@ Public Class cRcpClntVimaccBase : Inherits cRcpBase
       Return False
     End If
 
-    Dim sLine As String
-    sLine = "cmd=" & sCmd & vbCrLf
-    If TcpSend(sLine) = False Then
+    If TcpSend("cmd=" & sCmd & vbCrLf) = False Then
       LogMgr.LogMsg(Me, Me.GetType.ToString & ".RcpSendCmd: Could not send following command to '" & RemoteRcpEndpointDescription & " cause TcpSend failed: " & sCmd, LOGLEVEL.ERR02)
       Return False
     End If
