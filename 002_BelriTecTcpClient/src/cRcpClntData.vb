@@ -158,7 +158,7 @@ Public Class cRcpClntData
 
     End Sub
 
-    Private Sub cRcpClntData_evAesDecoderStatus(iTcpIdx As Integer, iAesPacketsDecoded As Integer, iAesBytesDecoded As Integer, iAesBytesWaiting As Integer, iAesNextPacketLength As Integer) Handles Me.evTcpAesDecoderStatus
+    Private Sub cRcpClntData_evTcpAesDecoderStatus(iTcpIdx As Integer, iAesPacketsDecoded As Integer, iAesBytesDecoded As Integer, iAesBytesWaiting As Integer, iAesNextPacketLength As Integer) Handles Me.evTcpAesDecoderStatus
         RaiseEvent evAesDecoderStatus(Me, iTcpIdx, iAesPacketsDecoded, iAesBytesDecoded, iAesBytesWaiting, iAesNextPacketLength)
     End Sub
 
