@@ -16,7 +16,7 @@ Public Class cRcpClntData
     Public Event evDisposing(Sender As Object)
 
     'Event, wenn Client das Protokoll aktivieren möchte ----------------------------------------------------------------
-    Public Event evTargetParamsReceived(Sender As Object, sDev As String, sSuite As String)
+    Public Event evTargetParamsReceived(Sender As Object, sTargetHostName As String, sTargetPort As String)
 
     'Event, wenn Daten vom Remote-Server empfangen wurden --------------------------------------------------------------
     Public Event evDataReceivedFromServer(Sender As Object, abyData As Byte())
