@@ -130,8 +130,8 @@ Public Class cRcpClntData
         Dim abyAesKey(-1) As Byte
         If m_bEncrypt Then
             ReDim abyAesKey(32)
-            Using nrg As RNGCryptoServiceProvider = New RNGCryptoServiceProvider
-                nrg.GetBytes(abyAesKey)
+            Using rng As RNGCryptoServiceProvider = New RNGCryptoServiceProvider
+                rng.GetBytes(abyAesKey)
             End Using
 
             sLogin = sLogin & " acryt=" & Convert.ToBase64String(abyAesKey)
@@ -192,9 +192,9 @@ Public Class cRcpClntData
                     Dim abyOK As Byte() = Encoding.Default.GetBytes(s & vbNewLine)
                     Dim iDataLen As Integer = abyData.Length - abyOK.Length
                     If iDataLen > 0 Then
-                        Dim abyData1(0 To iDataLen - 1) As Byte
-                        Array.ConstrainedCopy(abyData, abyOK.Length, abyData1, 0, iDataLen)
-                        RaiseEvent evDataReceivedFromServer(Me, abyData1)
+                        Dim abyNewData(0 To iDataLen - 1) As Byte
+                        Array.ConstrainedCopy(abyData, abyOK.Length, abyNewData, 0, iDataLen)
+                        RaiseEvent evDataReceivedFromServer(Me, abyNewData)
                     End If
                 End If
             End If
