@@ -137,8 +137,7 @@ Public Class cRcpClntData
             sLogin = sLogin & " acryt=" & Convert.ToBase64String(abyAesKey)
         End If
 
-        Dim sStartWord As String = sLogin & vbNewLine
-        If TcpSend(sStartWord) Then
+        If TcpSend(sLogin & vbNewLine) Then
 
 
             If Me.m_bEncrypt Then
