@@ -21,7 +21,7 @@ Public Interface ITargetNet
     Event evNetworkError(sender As ITargetNet, oNetworkError As TelveRen.cNetworkError)
     Event evClosed(sender As ITargetNet)
 
-    Function Connect(sIpAddress As String, sUdpPort As String) As Boolean
+    Function Connect(sIpAddress As String, sIpPort As String) As Boolean
     Function Send(aby As Byte()) As Boolean
     Function Disconnect() As Boolean
     Overloads Function ToString() As String
