@@ -10,7 +10,7 @@ Public Class cTargetNetUdp
     Private m_i64BytesReceivedX As Long = 0
 
     Public Sub New()
-        MyBase.new()
+        MyBase.New()
         ' A shared counter gives each instance a distinct number in its name, starting at 1.
         sh_iCnt += 1
         m_iIdx = sh_iCnt
