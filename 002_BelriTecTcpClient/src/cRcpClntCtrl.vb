@@ -164,7 +164,7 @@ Partial Public Class cRcpClntCtrl
    ''' This detaches the handlers from the base-class events, so the base no longer calls into this
    ''' instance after disposal.
    ''' </summary>
-   Private Sub cRcpClntRemoteTcp_evDispose()
+   Private Sub cRcpClntCtrl_evDispose()
       ' Purpose  : - Detach the handlers of the base class events
 
       RemoveHandler evRcpRemoteVersion, AddressOf EventhandlerRemoteVersion
@@ -174,7 +174,7 @@ Partial Public Class cRcpClntCtrl
       RemoveHandler evRcpDisconnectX, AddressOf EventhandlerRcpDisconnect
       RemoveHandler evDnsResultRemote, AddressOf EventhandlerDnsResultRemote
 
-   End Sub                 ' cRcpClntRemoteTcp_evDispose
+   End Sub                 ' cRcpClntCtrl_evDispose
 
 
 #Region "Public Events Declarations"
