@@ -407,7 +407,7 @@ Partial Public Class cRcpClntCtrl
                ' Success needs the exact result "OK". Anything else, including a missing result,
                ' gives bSuccess False and a WARN log entry.
                Dim bOk = sResult = "OK"
-               Dim eMsgId = If(bOk, MellaVik.MellaVik.MSGLEVEL.INFO, MellaVik.MellaVik.MSGLEVEL.WARN)
+               Dim eMsgLevel = If(bOk, MellaVik.MellaVik.MSGLEVEL.INFO, MellaVik.MellaVik.MSGLEVEL.WARN)
                Dim iNrOfForwardJobs = 0
                ' iNrOfForwardJobs goes to the event ByRef, so a handler can write the current job
                ' count back. If no handler sets it, it stays 0 and the log shows " --> N/A". A
@@ -416,7 +416,7 @@ Partial Public Class cRcpClntCtrl
                Dim sNrOfForwardJobs = If(iNrOfForwardJobs > 0, " --> FJ[" & iNrOfForwardJobs & "]", " --> N/A")
                ' This logs under this control's InstanceName, at INFO on success and WARN
                ' otherwise.
-               MellaVik.MellaVik.MideVia_Msg(Me, eMsgId, InstanceName, sRsp & ": " & sResultDescr & " {" & oForwardJobParams.ToString & "}" & sNrOfForwardJobs)
+               MellaVik.MellaVik.MideVia_Msg(Me, eMsgLevel, InstanceName, sRsp & ": " & sResultDescr & " {" & oForwardJobParams.ToString & "}" & sNrOfForwardJobs)
 
             ' The server asks this client to open a new data connection. Only a parameter object
             ' built from the line is passed on; the connecting is done by the event's handlers.
