@@ -336,7 +336,7 @@ Partial Public Class cRcpClntCtrl
          Else
             ' Only this hint is passed as the second message argument. The status text itself
             ' names the outdated server.
-            Dim sVersMsg = "Please update BelriTec TCP Server at least to version 0.1.0.7"
+            Dim sVersMsg = "Please update BelriTec TCP Server at least to version " & cnstMinimumRequiredServerVersion
             sStatDescr = "Outdated version of BelriTec TCP Server" & sStatDescr
             MellaVik.MellaVik.MideVia_Msg(Me, MellaVik.MellaVik.MSGLEVEL.WARN, cnstRemoteStationType, sStatDescr, sVersMsg)
             ' The update hint is appended only after logging, where it went as a separate
