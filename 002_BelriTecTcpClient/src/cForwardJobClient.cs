@@ -128,13 +128,11 @@ namespace BelriTecTcp_Client
         {
             if (m_oDataLogger is not null)
             {
-                frmDataLogger oDataLogger = m_oDataLogger;
-                cRcpClntData sender2 = sender;
                 string Caller = oNetworkError.Caller;
                 string ErrorDescription = oNetworkError.ErrorDescription;
                 // The logger takes both strings by reference. Only Caller is written back to the
                 // error object.
-                oDataLogger.DataConnectionError(sender2, ref Caller, ref ErrorDescription);
+                m_oDataLogger.DataConnectionError(sender, ref Caller, ref ErrorDescription);
                 oNetworkError.Caller = Caller;
             }
         }
