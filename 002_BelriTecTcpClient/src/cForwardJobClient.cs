@@ -128,12 +128,12 @@ namespace BelriTecTcp_Client
         {
             if (m_oDataLogger is not null)
             {
-                string Caller = oNetworkError.Caller;
-                string ErrorDescription = oNetworkError.ErrorDescription;
+                string sCaller = oNetworkError.Caller;
+                string sErrorDescription = oNetworkError.ErrorDescription;
                 // The logger takes both strings by reference. Only Caller is written back to the
                 // error object.
-                m_oDataLogger.DataConnectionError(sender, ref Caller, ref ErrorDescription);
-                oNetworkError.Caller = Caller;
+                m_oDataLogger.DataConnectionError(sender, ref sCaller, ref sErrorDescription);
+                oNetworkError.Caller = sCaller;
             }
         }
 
