@@ -44,8 +44,7 @@ namespace BelriTecTcp_Client
             catch (Exception error)
             {
                 ProjectData.SetProjectError(error);
-                Exception ex = error;
-                MideVia_Msg(null, MSGLEVEL.msgCRIT, "AccVmsGlobal", "MoveFile(" + sSrcPath + ", " + sDstPath + ") results in " + ex.ToString());
+                MideVia_Msg(null, MSGLEVEL.msgCRIT, "AccVmsGlobal", "MoveFile(" + sSrcPath + ", " + sDstPath + ") results in " + error.ToString());
                 ProjectData.ClearProjectError();
             }
         }
