@@ -164,7 +164,7 @@ Public Class cRcpClntData
         End If
     End Sub
 
-    Private Sub cRcpClntData_evAesDecoderStatus(ByVal iTcpIdx As Integer, ByVal iAesPacketsDecoded As Integer, ByVal iAesBytesDecoded As Integer, ByVal iAesBytesWaiting As Integer, ByVal iAesNextPacketLength As Integer) Handles Me.evTcpAesDecoderStatus
+    Private Sub cRcpClntData_evTcpAesDecoderStatus(ByVal iTcpIdx As Integer, ByVal iAesPacketsDecoded As Integer, ByVal iAesBytesDecoded As Integer, ByVal iAesBytesWaiting As Integer, ByVal iAesNextPacketLength As Integer) Handles Me.evTcpAesDecoderStatus
         RaiseEvent evAesDecoderStatus(Me, iTcpIdx, iAesPacketsDecoded, iAesBytesDecoded, iAesBytesWaiting, iAesNextPacketLength)
     End Sub
 
