@@ -133,14 +133,14 @@ Public Class cDataConnection
     ''' <summary>
     ''' The server has accepted the data link and names the target: the socket to it is made and connected.
     ''' </summary>
-    Private Sub m_oRcpClntData_evTargetParamsReceived(oSender As cRcpClntData, sTargetHostName As String, sTargetServerParam As String) Handles m_oRcpClntData.evTargetParamsReceived
+    Private Sub m_oRcpClntData_evTargetParamsReceived(oSender As cRcpClntData, sTargetHostName As String, sTargetPort As String) Handles m_oRcpClntData.evTargetParamsReceived
         m_oDataLogger.DataConnectionEstablished(Me)
         If UCase(m_oParams.ForwardJobParams.Layer4Protocol) = "UDP" Then
             m_oTargetNet = New BelriTecTcp_Client.cTargetNetUdp
         Else
             m_oTargetNet = New BelriTecTcp_Client.cTargetNetTcp
         End If
-        If Not m_oTargetNet.Connect(sTargetHostName, sTargetServerParam) Then Disconnect("target " & sTargetHostName & ":" & sTargetServerParam & " cannot be connected")
+        If Not m_oTargetNet.Connect(sTargetHostName, sTargetPort) Then Disconnect("target " & sTargetHostName & ":" & sTargetPort & " cannot be connected")
     End Sub
 
     Private Sub m_oRcpClntData_evDataReceivedFromServer(oSender As cRcpClntData, abyData() As Byte) Handles m_oRcpClntData.evDataReceivedFromServer

@@ -20,7 +20,7 @@ Public Class cRcpClntData
 
 #Region "event"
     Public Event evAesDecoderStatus(ByVal oSender As cRcpClntData, ByVal iTcpIdx As Integer, ByVal iAesPacketsDecoded As Integer, ByVal iAesBytesDecoded As Integer, ByVal iAesBytesWaiting As Integer, ByVal iAesNextPacketLength As Integer)
-    Public Event evTargetParamsReceived(ByVal oSender As cRcpClntData, ByVal sTargetHostName As String, ByVal sTargetServerParam As String)
+    Public Event evTargetParamsReceived(ByVal oSender As cRcpClntData, ByVal sTargetHostName As String, ByVal sTargetPort As String)
     Public Event evDataReceivedFromServer(ByVal oSender As cRcpClntData, ByVal abyData() As Byte)
     Public Event evDataSentToServer(ByVal rRcpClntData As cRcpClntData, ByVal abySentToServer() As Byte)
     Public Shadows Event evNetworkError(ByVal Sender As cRcpClntData, ByVal oNetworkError As TelveRen.cNetworkError)
@@ -192,7 +192,7 @@ Public Class cRcpClntData
             If iPos > 0 AndAlso sRcv.StartsWith("connect OK, target=") Then
                 sRcv = sRcv.Substring(0, iPos - 1)
                 Dim asTarget() As String = Split(sRcv.Substring("connect OK, target=".Length), ":")
-                ' Only exactly "host:param" is accepted. Any other shape leaves the flag False, so
+                ' Only exactly "host:port" is accepted. Any other shape leaves the flag False, so
                 ' the next packets are still checked for the reply.
                 If asTarget.Length = 2 Then
                     'Parameter des Zielrechners
