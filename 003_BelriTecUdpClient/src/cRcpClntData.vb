@@ -153,9 +153,9 @@ Public Class cRcpClntData
             If m_bEncrypt Then
                 Dim oSec As New MellaVik.cSEC("<SEC_KEY_PLACEHOLDER>")
                 ' ToArray makes a new array, so Encode does not work on abyAesKey itself.
-                Dim abyData() As Byte = abyAesKey.ToArray
-                If oSec.Encode(abyData) Then
-                    Tcp.ActivateAes(abyData) 'empfangene Daten vom Server werden nach der Protokoll-Anmeldung mit AES verschlüsselt
+                Dim abyKey() As Byte = abyAesKey.ToArray
+                If oSec.Encode(abyKey) Then
+                    Tcp.ActivateAes(abyKey) 'empfangene Daten vom Server werden nach der Protokoll-Anmeldung mit AES verschlüsselt
                 End If
             End If
         Else
@@ -201,15 +201,15 @@ Public Class cRcpClntData
                     bIsDataTransmitter = True
 
                     'remove protocol handshake data
-                    Dim abyCrLf() As Byte = System.Text.Encoding.Default.GetBytes(sRcv & ControlChars.CrLf)
+                    Dim abyOK() As Byte = System.Text.Encoding.Default.GetBytes(sRcv & ControlChars.CrLf)
                     ' Example: a 30-byte packet whose reply line plus CrLf takes 25 bytes leaves
                     ' iLen = 5 payload bytes to forward.
-                    Dim iLen As Integer = abyData.Length - abyCrLf.Length
+                    Dim iLen As Integer = abyData.Length - abyOK.Length
 
                     If iLen > 0 Then
                         'data without Protokoll-Header reveived
                         Dim abyNewData(0 To iLen - 1) As Byte
-                        Array.ConstrainedCopy(abyData, abyCrLf.Length, abyNewData, 0, iLen)
+                        Array.ConstrainedCopy(abyData, abyOK.Length, abyNewData, 0, iLen)
                         RaiseEvent evDataReceivedFromServer(Me, abyNewData)
                     End If
                 End If
