@@ -22,7 +22,7 @@ Public Class cRcpClntData
     Public Event evAesDecoderStatus(ByVal oSender As cRcpClntData, ByVal iTcpIdx As Integer, ByVal iAesPacketsDecoded As Integer, ByVal iAesBytesDecoded As Integer, ByVal iAesBytesWaiting As Integer, ByVal iAesNextPacketLength As Integer)
     Public Event evTargetParamsReceived(ByVal oSender As cRcpClntData, ByVal sTargetHostName As String, ByVal sTargetPort As String)
     Public Event evDataReceivedFromServer(ByVal oSender As cRcpClntData, ByVal abyData() As Byte)
-    Public Event evDataSentToServer(ByVal rRcpClntData As cRcpClntData, ByVal abySentToServer() As Byte)
+    Public Event evDataSentToServer(ByVal oSender As cRcpClntData, ByVal abySentToServer() As Byte)
     Public Shadows Event evNetworkError(ByVal Sender As cRcpClntData, ByVal oNetworkError As TelveRen.cNetworkError)
     Public Event evDisposing(ByVal oSender As cRcpClntData)
 #End Region
