@@ -40,12 +40,12 @@ Public Class cDstNetTcp
     ''' <summary>
     ''' These events are private and can be reached only through ITargetNet.
     ''' </summary>
-    Private Event IDstNet_evConnected As ITargetNet.evConnectedEventHandler Implements ITargetNet.evConnected
-    Private Event IDstNet_evDnsResultLocal(oIDstNet As ITargetNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements ITargetNet.evDnsResultLocal
-    Private Event IDstNet_evDnsResultRemote(oIDstNet As ITargetNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements ITargetNet.evDnsResultRemote
-    Private Event IDstNet_evDataReceived(OIDstnet As ITargetNet, ByVal aby() As Byte) Implements ITargetNet.evDataReceived
-    Private Event IDstNet_evNetworkError(oIDstNet As ITargetNet, oNetworkError As cNetworkError) Implements ITargetNet.evNetworkError
-    Private Event IDstNet_evClosed As ITargetNet.evClosedEventHandler Implements ITargetNet.evClosed
+    Private Event ITargetNet_evConnected As ITargetNet.evConnectedEventHandler Implements ITargetNet.evConnected
+    Private Event ITargetNet_evDnsResultLocal(sender As ITargetNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements ITargetNet.evDnsResultLocal
+    Private Event ITargetNet_evDnsResultRemote(sender As ITargetNet, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String) Implements ITargetNet.evDnsResultRemote
+    Private Event ITargetNet_evDataReceived(sender As ITargetNet, ByVal aby() As Byte) Implements ITargetNet.evDataReceived
+    Private Event ITargetNet_evNetworkError(sender As ITargetNet, oNetworkError As cNetworkError) Implements ITargetNet.evNetworkError
+    Private Event ITargetNet_evClosed As ITargetNet.evClosedEventHandler Implements ITargetNet.evClosed
 
 #End Region
 
@@ -130,11 +130,11 @@ Public Class cDstNetTcp
 #Region "TCP Callbacks"
 
     Private Sub EventhandlerDnsResultLocal(ByVal sender As ctlDnsHostName, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String)
-        RaiseEvent IDstNet_evDnsResultLocal(Me, hostnamestatus, sIpa, sDnsName)
+        RaiseEvent ITargetNet_evDnsResultLocal(Me, hostnamestatus, sIpa, sDnsName)
     End Sub
 
     Private Sub EventhandlerDnsResultRemote(ByVal sender As ctlDnsHostName, ByVal hostnamestatus As ctlDnsHostName.GETHOSTNAMESTAT, ByRef sIpa As String, ByRef sDnsName As String)
-        RaiseEvent IDstNet_evDnsResultRemote(Me, hostnamestatus, sIpa, sDnsName)
+        RaiseEvent ITargetNet_evDnsResultRemote(Me, hostnamestatus, sIpa, sDnsName)
     End Sub
 
     Private Sub EventhandlerTcpConnected()
@@ -146,7 +146,7 @@ Public Class cDstNetTcp
         ' Queued chunks are flushed before evConnected is raised, so they reach the local
         ' application ahead of anything the owner sends in reply to that event.
         SendQueuedReceivedDataToLocalApp()
-        RaiseEvent IDstNet_evConnected(Me)
+        RaiseEvent ITargetNet_evConnected(Me)
     End Sub
 
     Private Sub EventhandlerTcpIncomingData(ByRef abyData() As Byte, ByRef bIsThisForMe As Boolean)
@@ -156,7 +156,7 @@ Public Class cDstNetTcp
             MideVia_Msg(Me, M_DEBUG_TCP, MyBase.InstanceName, "0 byte packet received")
             Exit Sub
         End If
-        RaiseEvent IDstNet_evDataReceived(Me, abyData)
+        RaiseEvent ITargetNet_evDataReceived(Me, abyData)
         ' Setting the ByRef flag tells the caller that this instance took the data.
         bIsThisForMe = True
     End Sub
@@ -171,12 +171,12 @@ Public Class cDstNetTcp
         ' The error is marked as handled by this instance before it is logged and passed on.
         oNetworkError.ThisErrorWasHandledBy(Me)
         MideVia_Msg(Me, M_DEBUG_TCP, MyBase.InstanceName & ": " & oNetworkError.Caller, oNetworkError.ErrorDescription)
-        RaiseEvent IDstNet_evNetworkError(Me, oNetworkError)
+        RaiseEvent ITargetNet_evNetworkError(Me, oNetworkError)
     End Sub
 
     Private Sub EventhandlerClosed()
         MideVia_Msg(Me, M_LOGONLY, MyBase.InstanceName, "TCP disconnected")
-        RaiseEvent IDstNet_evClosed(Me)
+        RaiseEvent ITargetNet_evClosed(Me)
     End Sub
 
 #End Region
