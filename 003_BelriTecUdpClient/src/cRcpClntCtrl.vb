@@ -34,7 +34,7 @@ Public Class cRcpClntCtrl : Inherits cRcpClntNplBase
    ''' Mirrors the constructor's AddHandler list one for one; a handler left attached keeps
    ''' receiving base-class events after dispose.
    ''' </summary>
-   Private Sub cRcpClntRemoteTcp_evDispose() Handles MyBase.evDispose
+   Private Sub cRcpClntCtrl_evDispose() Handles MyBase.evDispose
       RemoveHandler MyBase.evRcpRemoteVersion, AddressOf EventhandlerRemoteVersion
       RemoveHandler MyBase.evRcpLoginOk, AddressOf EventhandlerLoginOk
       RemoveHandler MyBase.evRcpLineReceived, AddressOf EventhandlerRcpLineReceived
