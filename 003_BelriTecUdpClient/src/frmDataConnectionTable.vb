@@ -184,7 +184,7 @@ Public Class frmDataConnectionTable
             .Columns(eCols.QueueSend).Width = 38
         End With
     End Sub
-    Private Sub Me_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv.CellClick
+    Private Sub dgv_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgv.CellClick
         If (e.RowIndex >= 0) Then
             Select Case e.ColumnIndex
                 Case eCols.CloseButton     'User has clicked on a Button used as a Tcp connection Close command
