@@ -70,11 +70,10 @@ Public Class frmDataConnectionTable
         Dim oRow As DataGridViewRow
         oRow = GetRowFromDataLinkId(oDataConnectionParams.DataLinkId)
         If (oRow IsNot Nothing) Then
-            ' Literal indices 5 and 4 are eCols.SourceIpa and eCols.SourceName.
-            oRow.Cells(5).Value = oDataConnectionParams.SourceIpa
-            oRow.Cells(4).Value = oDataConnectionParams.SourceDns
+            oRow.Cells(eCols.SourceIpa).Value = oDataConnectionParams.SourceIpa
+            oRow.Cells(eCols.SourceName).Value = oDataConnectionParams.SourceDns
             Dim oCon As cDataConnection
-            oCon = oRow.Cells(0).Value
+            oCon = oRow.Cells(eCols.DataConnection).Value
             If (oCon IsNot Nothing) Then
                 oCon.Params.SourceIpa = oDataConnectionParams.SourceIpa
                 oCon.Params.SourceDns = oDataConnectionParams.SourceDns
