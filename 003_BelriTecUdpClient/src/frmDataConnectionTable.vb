@@ -231,12 +231,12 @@ Public Class frmDataConnectionTable
                     'Zeit seit Build
                     Dim oDate As Date
                     oDate = oRow.Cells(eCols.Start).Value
-                    Dim oTimeNow As TimeSpan
+                    Dim oDuration As TimeSpan
                     ' Elapsed time since the Start cell, which holds Now from when the row was
                     ' added.
-                    oTimeNow = New TimeSpan(Now.Ticks - oDate.Ticks)
+                    oDuration = New TimeSpan(Now.Ticks - oDate.Ticks)
 
-                    oRow.Cells(eCols.Duration).Value = oTimeNow
+                    oRow.Cells(eCols.Duration).Value = oDuration
                     oRow.Cells(eCols.Fwd2).Value = oCon.ClientServerConnectionToken
                     oRow.Cells(eCols.QueueSend).Value = oCon.LocalQueueSizeSend
                     oRow.Cells(eCols.BytesSent).Value = oCon.BytesSent
