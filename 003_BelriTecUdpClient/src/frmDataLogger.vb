@@ -175,7 +175,7 @@ Public Class frmDataLogger
             If row.Cells(3).Selected Then sb.Append("(" & MideVia_ValueToStringSafe(row.Cells(3)) & "Bytes) ")
             If row.Cells(4).Selected Then sb.Append(MideVia_ValueToStringSafe(row.Cells(4)) & " ")
             If row.Cells(5).Selected Then
-                Dim aby() As Byte = row.Cells(CInt(eDataLoggerCols.DLC_RawData)).Value
+                Dim aby() As Byte = row.Cells(eDataLoggerCols.DLC_RawData).Value
                 If aby IsNot Nothing AndAlso aby.Length Then
                     sb.Append(MideVia_aByte2StringHex(aby) & "")
                 End If
@@ -183,7 +183,7 @@ Public Class frmDataLogger
             End If
 
             If row.Cells(6).Selected Then
-                Dim aby() As Byte = row.Cells(CInt(eDataLoggerCols.DLC_RawData)).Value
+                Dim aby() As Byte = row.Cells(eDataLoggerCols.DLC_RawData).Value
                 If aby IsNot Nothing AndAlso aby.Length Then
                     Dim s As String = encselLog.Encoding.GetString(aby)
                     s = s.Replace(vbNullChar, "")
