@@ -170,11 +170,11 @@ Public Class frmDataLogger
         For i As Integer = 0 To dgv.Rows.Count - 1
             Dim row As DataGridViewRow = dgv.Rows(i)
 
-            If row.Cells(0).Selected Then sb.Append(MideVia_ValueToStringSafe(row.Cells(0)) & ": ")
-            If row.Cells(1).Selected Then sb.Append("TCP[" & MideVia_ValueToStringSafe(row.Cells(1)) & "] ")
-            If row.Cells(3).Selected Then sb.Append("(" & MideVia_ValueToStringSafe(row.Cells(3)) & "Bytes) ")
-            If row.Cells(4).Selected Then sb.Append(MideVia_ValueToStringSafe(row.Cells(4)) & " ")
-            If row.Cells(5).Selected Then
+            If row.Cells(eDataLoggerCols.DLC_Time).Selected Then sb.Append(MideVia_ValueToStringSafe(row.Cells(eDataLoggerCols.DLC_Time)) & ": ")
+            If row.Cells(eDataLoggerCols.DLC_Connection).Selected Then sb.Append("TCP[" & MideVia_ValueToStringSafe(row.Cells(eDataLoggerCols.DLC_Connection)) & "] ")
+            If row.Cells(eDataLoggerCols.DLC_ByteCnt).Selected Then sb.Append("(" & MideVia_ValueToStringSafe(row.Cells(eDataLoggerCols.DLC_ByteCnt)) & "Bytes) ")
+            If row.Cells(eDataLoggerCols.DLC_Direction).Selected Then sb.Append(MideVia_ValueToStringSafe(row.Cells(eDataLoggerCols.DLC_Direction)) & " ")
+            If row.Cells(eDataLoggerCols.DLC_HexDump).Selected Then
                 Dim aby() As Byte = row.Cells(eDataLoggerCols.DLC_RawData).Value
                 If aby IsNot Nothing AndAlso aby.Length Then
                     sb.Append(MideVia_aByte2StringHex(aby) & "")
@@ -182,7 +182,7 @@ Public Class frmDataLogger
                 sb.AppendLine()
             End If
 
-            If row.Cells(6).Selected Then
+            If row.Cells(eDataLoggerCols.DLC_TextDump).Selected Then
                 Dim aby() As Byte = row.Cells(eDataLoggerCols.DLC_RawData).Value
                 If aby IsNot Nothing AndAlso aby.Length Then
                     Dim s As String = encselLog.Encoding.GetString(aby)
