@@ -127,8 +127,8 @@ Public Class frmDataLogger
         End If
     End Sub
 
-    Private Sub encselLog_TextChanged(sender As Object, ByRef sEndcoding As String) Handles encselLog.evEncodingChanged
-        If frmConfig.Cfg IsNot Nothing Then frmConfig.Cfg.ChangeParam(tokenLogEncoding, sEndcoding, False)
+    Private Sub encselLog_evEncodingChanged(sender As Object, ByRef sEncoding As String) Handles encselLog.evEncodingChanged
+        If frmConfig.Cfg IsNot Nothing Then frmConfig.Cfg.ChangeParam(tokenLogEncoding, sEncoding, False)
     End Sub
 
 
