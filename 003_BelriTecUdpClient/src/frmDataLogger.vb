@@ -48,7 +48,7 @@ Public Class frmDataLogger
     ''' </summary>
     ''' <param name="oForwardJobParams">the forwardJob's parameters</param>
     Public Sub UpdateHeader(oForwardJobParams As cForwardJobParams)
-        Me.Text = "DataLogger for ForwardJob[" & CStr(m_oRow.Index + 1) & "]    " &
+        Me.Text = "DataLogger for ForwardJob[" & m_oRow.Index + 1 & "]    " &
                     frmMain.tbServerHostNameOrIpa.Text & ":" & oForwardJobParams.ServerPort &
                 " --> " & oForwardJobParams.DstIpa & ":" & oForwardJobParams.DstPort
     End Sub
@@ -67,7 +67,7 @@ Public Class frmDataLogger
 
     Public Sub AesDecoderStatusChanged(sender As cDataConnection, iTcpIdx As Integer, iAesPacketsDecoded As Integer, iAesBytesDecoded As Integer, iAesBytesWaiting As Integer, iAesNextPacketLength As Integer)
         If chbAes.Checked Then
-            dgv.Rows.Add(Now.ToString("HH:mm:ss.FFF"), sender.index, sender.Params.SourceIpa, iAesBytesDecoded, "<--", CStr(iAesPacketsDecoded) & " AES packets decoded @TCP[" & iTcpIdx & "]", If(iAesBytesWaiting = 0, "", CStr(iAesBytesWaiting) & " encrypted bytes are waiting until next AES packet with " & iAesNextPacketLength & " bytes is complete"), New Byte() {})
+            dgv.Rows.Add(Now.ToString("HH:mm:ss.FFF"), sender.index, sender.Params.SourceIpa, iAesBytesDecoded, "<--", iAesPacketsDecoded & " AES packets decoded @TCP[" & iTcpIdx & "]", If(iAesBytesWaiting = 0, "", iAesBytesWaiting & " encrypted bytes are waiting until next AES packet with " & iAesNextPacketLength & " bytes is complete"), New Byte() {})
         End If
     End Sub
 
