@@ -39,7 +39,7 @@ Public Class cRcpSvrCtrl
         AddHandler Me.evRcpDisconnectX, AddressOf EventhandlerRcpDisconnect
     End Sub
 
-    Private Sub cRcpSvrRemoteTcp_evDispose()
+    Private Sub cRcpSvrCtrl_evDispose()
         ' Handlers are removed before the lists are cleared and set to Nothing, so no RCP event
         ' runs against the torn-down lists.
         RemoveHandler Me.evCheckVersion, AddressOf EventhandlerCheckVersion

@@ -57,7 +57,7 @@ Public Class cRcpSvrCtrl
     ''' Raise evDisposed first, while the row and reason are still set. Then unhook the base events
     ''' and dispose every forward job and data connection this client owns.
     ''' </summary>
-    Private Sub cRcpSvrRemoteTcp_evDispose() Handles MyBase.evDispose
+    Private Sub cRcpSvrCtrl_evDispose() Handles MyBase.evDispose
         ' Raised before the handlers are detached and the child jobs are disposed, so subscribers
         ' still get the row and the reason; the reason is Nothing when no logout, RCP error or
         ' disconnect has set one.

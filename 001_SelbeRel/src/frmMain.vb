@@ -232,7 +232,7 @@ Partial Public Class frmMain
         End Get
     End Property
 
-    Private Sub comboIpAddress_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboIpAddress.SelectedIndexChanged
+    Private Sub comboIpAddress_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboIpAddress.SelectedIndexChanged
         If MellaVik.MellaVik.MideVia_AppStatus = MellaVik.MellaVik.APPSTATUS.READY Then
             Dim sCaller As String
             sCaller = "change listening IP address to '" & comboIpAddress.Text & "'"
