@@ -48,7 +48,7 @@ Partial Public Class frmConfig
     End If
   End Sub
 
-  Private Sub m_frmReservedIpPorts_evWhitelistModeChenged(sender As Object) Handles m_frmReservedIpPorts.evWhitelistModeChenged
+  Private Sub m_frmReservedIpPorts_evWhitelistModeChanged(sender As Object) Handles m_frmReservedIpPorts.evWhitelistModeChanged
     If Cfg IsNot Nothing Then
       ' Stored as Boolean.ToString text and read back with MideVia_String2Boolean.
       Cfg.ChangeParam("ReservedIpPortsAsWhitelist", m_frmReservedIpPorts.chbWhitelist.Checked.ToString, False)

@@ -10,7 +10,7 @@ Public Class frmReservedIpPorts
     End Sub
 
     Public Event evPortListChanged(ByVal sender As Object, ByVal sCfgData As String)
-    Public Event evWhitelistModeChenged(ByVal sender As Object)
+    Public Event evWhitelistModeChanged(ByVal sender As Object)
 
     Public Function IsReserved(ByVal uiPort As UInteger) As Boolean
         Dim IsPortFound As Boolean = m_loprReservedRanges.Any(Function(pr) uiPort >= pr.StartPort AndAlso uiPort <= pr.EndPort)
@@ -104,7 +104,7 @@ Public Class frmReservedIpPorts
     End Sub
 
     Private Sub chbWhitelist_CheckedChanged(sender As Object, e As EventArgs) Handles chbWhitelist.CheckedChanged
-        RaiseEvent evWhitelistModeChenged(Me)
+        RaiseEvent evWhitelistModeChanged(Me)
     End Sub
 
     Private Sub cbInfo_Click(sender As Object, e As EventArgs) Handles cbInfo.Click
