@@ -402,8 +402,8 @@ Public Class SelbeRelTests
                                             "clientipa2target=192.0.2.5" & vbTab & "clientdns2target=client.example" & vbTab & "clientport2target=5555" & vbTab & "targetconnected=True" & vbTab & JobParams(iJobPort)
                 oClnt.RcpSendCmd("newnetinfos" & vbTab & sConnection, "")
                 Assert.True(UiPump.WaitFor(Function() oRow.Cells(frm.DC_Fwd3.Index).Style.BackColor = Color.Lime))
-                Assert.Equal("target.example", oRow.Cells(frm.DC_TagetIpa.Index).Value)
-                Assert.Equal("192.0.2.5", oRow.Cells(frm.DC_IPaddresFromTarget.Index).Value)
+                Assert.Equal("target.example", oRow.Cells(frm.DC_TargetName.Index).Value)
+                Assert.Equal("192.0.2.5", oRow.Cells(frm.DC_ClientIpaToTarget.Index).Value)
                 Assert.Equal("client.example", oRow.Cells(frm.DC_ClientNameToTarget.Index).Value)
 
                 oClnt.RcpSendCmd("remotelogentry" & vbTab & "logmsg=seen by the client" & vbTab & "logtyp=1", "")

@@ -92,12 +92,12 @@ Partial Class frmMain
         Me.DC_ClientIpa = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_ClientName = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_ClientNameToTarget = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.DC_IPaddresFromTarget = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.DC_ClientIpaToTarget = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_ClientPortToTarget = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_Fwd3 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_TargetPort = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_TargetIpa = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.DC_TagetIpa = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.DC_TargetName = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_TargetOSI4 = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.DC_Close = New System.Windows.Forms.DataGridViewButtonColumn()
         Me.tbRcpPwd = New MellaVik.ctlSecurePwdEdit()
@@ -734,7 +734,7 @@ Partial Class frmMain
         Me.DataConnectionTable.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
         Me.DataConnectionTable.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.DataConnectionTable.ColumnHeadersHeight = 21
-        Me.DataConnectionTable.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DC_DataConnections, Me.DC_DCindex, Me.DC_FJindex, Me.DC_CCindex, Me.DC_StartTc, Me.DC_Duration, Me.DC_SourceName, Me.DC_SourceIpa, Me.DC_SourcePort, Me.DC_Fwd1, Me.DC_ServerPortToSource, Me.DC_SentBytes, Me.DC_ReceivedBytes, Me.DC_QueueSize, Me.DC_ServerName, Me.DC_ServerIpa, Me.DC_ServerNameFromClient, Me.DC_ServerIpaFromClient, Me.DC_ServerPortToClient, Me.DC_Fwd2, Me.DC_ClientPortToServer, Me.DC_ClientIpa, Me.DC_ClientName, Me.DC_ClientNameToTarget, Me.DC_IPaddresFromTarget, Me.DC_ClientPortToTarget, Me.DC_Fwd3, Me.DC_TargetPort, Me.DC_TargetIpa, Me.DC_TagetIpa, Me.DC_TargetOSI4, Me.DC_Close})
+        Me.DataConnectionTable.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.DC_DataConnections, Me.DC_DCindex, Me.DC_FJindex, Me.DC_CCindex, Me.DC_StartTc, Me.DC_Duration, Me.DC_SourceName, Me.DC_SourceIpa, Me.DC_SourcePort, Me.DC_Fwd1, Me.DC_ServerPortToSource, Me.DC_SentBytes, Me.DC_ReceivedBytes, Me.DC_QueueSize, Me.DC_ServerName, Me.DC_ServerIpa, Me.DC_ServerNameFromClient, Me.DC_ServerIpaFromClient, Me.DC_ServerPortToClient, Me.DC_Fwd2, Me.DC_ClientPortToServer, Me.DC_ClientIpa, Me.DC_ClientName, Me.DC_ClientNameToTarget, Me.DC_ClientIpaToTarget, Me.DC_ClientPortToTarget, Me.DC_Fwd3, Me.DC_TargetPort, Me.DC_TargetIpa, Me.DC_TargetName, Me.DC_TargetOSI4, Me.DC_Close})
         Me.DataConnectionTable.DisplayRowNumbers = False
         Me.DataConnectionTable.EditMode = System.Windows.Forms.DataGridViewEditMode.EditProgrammatically
         Me.DataConnectionTable.Location = New System.Drawing.Point(-1, 18)
@@ -939,14 +939,14 @@ Partial Class frmMain
         Me.DC_ClientNameToTarget.ToolTipText = "Name of client in target network"
         Me.DC_ClientNameToTarget.Width = 5
         '
-        'DC_IPaddresFromTarget
+        'DC_ClientIpaToTarget
         '
-        Me.DC_IPaddresFromTarget.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.None
-        Me.DC_IPaddresFromTarget.HeaderText = "IP address"
-        Me.DC_IPaddresFromTarget.Name = "DC_IPaddresFromTarget"
-        Me.DC_IPaddresFromTarget.ReadOnly = True
-        Me.DC_IPaddresFromTarget.ToolTipText = "IP address of client in target network"
-        Me.DC_IPaddresFromTarget.Width = 5
+        Me.DC_ClientIpaToTarget.AutoSizeMode = System.Windows.Forms.DataGridViewAutoSizeColumnMode.None
+        Me.DC_ClientIpaToTarget.HeaderText = "IP address"
+        Me.DC_ClientIpaToTarget.Name = "DC_ClientIpaToTarget"
+        Me.DC_ClientIpaToTarget.ReadOnly = True
+        Me.DC_ClientIpaToTarget.ToolTipText = "IP address of client in target network"
+        Me.DC_ClientIpaToTarget.Width = 5
         '
         'DC_ClientPortToTarget
         '
@@ -980,11 +980,11 @@ Partial Class frmMain
         Me.DC_TargetIpa.ReadOnly = True
         Me.DC_TargetIpa.Width = 85
         '
-        'DC_TagetIpa
+        'DC_TargetName
         '
-        Me.DC_TagetIpa.HeaderText = "Target"
-        Me.DC_TagetIpa.Name = "DC_TagetIpa"
-        Me.DC_TagetIpa.ReadOnly = True
+        Me.DC_TargetName.HeaderText = "Target"
+        Me.DC_TargetName.Name = "DC_TargetName"
+        Me.DC_TargetName.ReadOnly = True
         '
         'DC_TargetOSI4
         '
@@ -1173,12 +1173,12 @@ Partial Class frmMain
     Friend WithEvents DC_ClientIpa As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_ClientName As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_ClientNameToTarget As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DC_IPaddresFromTarget As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DC_ClientIpaToTarget As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_ClientPortToTarget As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_Fwd3 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_TargetPort As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_TargetIpa As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents DC_TagetIpa As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DC_TargetName As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_TargetOSI4 As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents DC_Close As System.Windows.Forms.DataGridViewButtonColumn
     Friend WithEvents RcpSvrCtrl As System.Windows.Forms.DataGridViewTextBoxColumn
