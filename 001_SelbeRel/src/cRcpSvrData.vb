@@ -230,7 +230,7 @@ Public Class cRcpSvrData
 
         If Len(sModule) Then sModule &= ": "
 
-        LogMgr.LogMsg(Me, Me.InstanceName & " with protocol " & p_sRcpName & " connected to " & Me.RemoteRcpEndpointDescription & " receives TcpError: Status=" & Me.GetStatus(-1) & ", Msg=" & sModule & sMsg, 3)
+        LogMgr.LogMsg(Me, Me.InstanceName & " with protocol " & p_sRcpName & " connected to " & Me.RemoteRcpEndpointDescription & " receives TcpError: Status=" & Me.GetStatus(-1) & ", Msg=" & sModule & sMsg, LOGLEVEL.ERR03)
         MideVia_Msg(Me, MsgLevel.error, Me.InstanceName, sModule & sMsg, "", Nothing, "", "RcpErrREMOTE_TCP_RCP")
 
         RaiseEvent evError(sModule & sMsg)

@@ -199,7 +199,7 @@ Public Class cSrcNet
 
         If Len(sModule) Then sModule &= ": "
 
-        LogMgr.LogMsg(Me, Me.InstanceName & " with protocol " & p_sRcpName & " receives TcpError: Status=" & Me.GetStatus(-1) & ", Msg=" & sModule & sMsg, 3)
+        LogMgr.LogMsg(Me, Me.InstanceName & " with protocol " & p_sRcpName & " receives TcpError: Status=" & Me.GetStatus(-1) & ", Msg=" & sModule & sMsg, LOGLEVEL.ERR03)
         MideVia_Msg(Me, MsgLevel.error, "Protokoll-Modul " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrREMOTE_TCP_RCP")
 
     End Sub

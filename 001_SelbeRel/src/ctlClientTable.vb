@@ -88,7 +88,7 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
         ' Besides logging, this restarts Start and Duration, so uptime counts from this
         ' connection.
         AddConnectionStatus(loRow)
-        LogMgr.LogMsg(Me, "New connection CC[" & oRcp.Index & "] from client " & GetClientInfo(loRow) & If(iClientCc = 0, "", " replaces CC[" & iClientCc & "]") & ": " & MideVia_ValueToStringSafe(loRow.Cells(eCols.ConnectionStatus)), 1)
+        LogMgr.LogMsg(Me, "New connection CC[" & oRcp.Index & "] from client " & GetClientInfo(loRow) & If(iClientCc = 0, "", " replaces CC[" & iClientCc & "]") & ": " & MideVia_ValueToStringSafe(loRow.Cells(eCols.ConnectionStatus)), ctlLog.LOGLEVEL.LOGlevInfo)
         AddHandler oRcp.evDisposed, AddressOf EventhandlerRcpDisposed
         Return loRow
     End Function
@@ -140,7 +140,7 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
             If loRow Is Nothing Then
                 'No other connection for this client_instance
                 oRow.Cells(eCols.ConnectionStatus).Value = "disconnected" & If(Len(sReason) = 0, "", " cause " & sReason)
-                LogMgr.LogMsg(Me, "Connection lost from client " & GetClientInfo(oRow) & ": " & MideVia_ValueToStringSafe(oRow.Cells(eCols.ConnectionStatus)), 1)
+                LogMgr.LogMsg(Me, "Connection lost from client " & GetClientInfo(oRow) & ": " & MideVia_ValueToStringSafe(oRow.Cells(eCols.ConnectionStatus)), ctlLog.LOGLEVEL.LOGlevInfo)
                 ' Recorded before the red colour is set. AddConnectionStatus resets Start, so the
                 ' fault duration counts from this point.
                 AddConnectionStatus(oRow)
