@@ -27,7 +27,7 @@ Public Class frmSystemMonitor
 	End Sub
 
 	Private Sub frmSystemMonitor_Load(sender As Object, e As EventArgs) Handles Me.Load
-		MellaVik.TimerMgr.Subscribe(CType(Me, MellaVik.ITimer), MellaVik.frmTimerMgr.TIMER_TYPE.TT_Timer1Second)
+		MellaVik.TimerMgr.Subscribe(Me, MellaVik.frmTimerMgr.TIMER_TYPE.TT_Timer1Second)
 	End Sub
 
 	Private Sub frmSystemMonitor_evTimer(eTimerType As MellaVik.frmTimerMgr.TIMER_TYPE, dblTimerValue As Double) Handles Me.evTimer
