@@ -185,10 +185,8 @@ Partial Public Class frmMain
         If cbListenForClients.BackColor = SystemColors.Control OrElse cbListenForClients.BackColor = Color.Red Then
             TryListen()
         Else
-            Dim sCaller As String
-            sCaller = "click on button '" & cbListenForClients.Text & _
-                "' when it has color " & cbListenForClients.BackColor.ToString()
-            StopListen(sCaller)
+            StopListen("click on button '" & cbListenForClients.Text & _
+                "' when it has color " & cbListenForClients.BackColor.ToString())
         End If
 
     End Sub
@@ -234,9 +232,7 @@ Partial Public Class frmMain
 
     Private Sub comboIpAddress_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboIpAddress.SelectedIndexChanged
         If MellaVik.MellaVik.MideVia_AppStatus = MellaVik.MellaVik.APPSTATUS.READY Then
-            Dim sCaller As String
-            sCaller = "change listening IP address to '" & comboIpAddress.Text & "'"
-            StopListen(sCaller)
+            StopListen("change listening IP address to '" & comboIpAddress.Text & "'")
             If frmConfig.Cfg IsNot Nothing Then
                 frmConfig.Cfg.ChangeParam("BindToThisIpa", comboIpAddress.Text, False)    ' no password now
             End If
@@ -245,9 +241,7 @@ Partial Public Class frmMain
 
     Private Sub tbClientListenPort_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbClientListenPort.TextChanged
         If MellaVik.MellaVik.MideVia_AppStatus = MellaVik.MellaVik.APPSTATUS.READY Then
-            Dim sCaller As String
-            sCaller = "change listening IP port to '" & tbClientListenPort.Text & "'"
-            StopListen(sCaller)
+            StopListen("change listening IP port to '" & tbClientListenPort.Text & "'")
             If frmConfig.Cfg IsNot Nothing Then
                 frmConfig.Cfg.ChangeParam("ClientListenPort", tbClientListenPort.Text, False)    ' no password now
             End If

@@ -258,10 +258,8 @@ Public Class frmReservedIpPorts
 
         ' Equal counts mean nothing was merged unless the text of the two lists differs. Different
         ' counts always mean a merge is possible.
-        Dim loMerges As Boolean = If(loprSortedReservedRanges.Count = m_loprMergedRanges.Count,
+        cbInfo.Visible = If(loprSortedReservedRanges.Count = m_loprMergedRanges.Count,
             Not loprSortedReservedRanges.Select(Function(pr) pr.ToString()).SequenceEqual(m_loprMergedRanges.Select(Function(pr) pr.ToString())), True)
-
-        cbInfo.Visible = loMerges
     End Sub
 
 #End Region
