@@ -60,13 +60,13 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
                 If loRow Is Nothing Then
                     'Found client connection for the same client_instance
                     iClientCc = MideVia_String2Int32(MideVia_ValueToStringSafe(oRow.Cells(eCols.CCindex)))
-                    Dim lo As cRcpSvrCtrl = oRow.Cells(eCols.RcpSvrCtl).Value
-                    If lo IsNot Nothing Then
+                    Dim oReplacedRcp As cRcpSvrCtrl = oRow.Cells(eCols.RcpSvrCtl).Value
+                    If oReplacedRcp IsNot Nothing Then
                         ' The replacement text is put into history before the new status
                         ' overwrites the cell.
                         oRow.Cells(eCols.ConnectionStatus).Value = "Client connection " & iClientCc & " was replaced by " & oRcp.Index
                         AddConnectionStatus(oRow)
-                        lo.Close()
+                        oReplacedRcp.Close()
                     End If
                     'Reuse existing row for client_instance
                     loRow = oRow
@@ -97,11 +97,11 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
     ''' Reference values such as the history list are then shared with the source row.
     ''' </summary>
     Function CloneWithValues(ByVal row As DataGridViewRow) As DataGridViewRow
-        Dim lo As DataGridViewRow = DirectCast(row.Clone, DataGridViewRow)
+        Dim oClone As DataGridViewRow = DirectCast(row.Clone, DataGridViewRow)
         For iCell As Integer = 0 To row.Cells.Count - 1
-            lo.Cells(iCell).Value = row.Cells(iCell).Value
+            oClone.Cells(iCell).Value = row.Cells(iCell).Value
         Next
-        CloneWithValues = lo
+        CloneWithValues = oClone
     End Function
     Private Sub SetNewRcp(ByVal oRow As DataGridViewRow, ByVal o As cRcpSvrCtrl)
         oRow.Cells(eCols.RcpSvrCtl).Value = o
@@ -165,8 +165,8 @@ Public Class ctlClientTable : Inherits MellaVik.cAccDataGridView
     Sub SelectRow(ByVal oRcpSvrCtrl As cRcpSvrCtrl)
         Dim loRow As DataGridViewRow = Nothing
         For Each oRow As DataGridViewRow In Me.Rows
-            Dim lo As cRcpSvrCtrl = oRow.Cells(eCols.RcpSvrCtl).Value
-            If lo Is oRcpSvrCtrl Then
+            Dim oRowRcp As cRcpSvrCtrl = oRow.Cells(eCols.RcpSvrCtl).Value
+            If oRowRcp Is oRcpSvrCtrl Then
                 loRow = oRow
                 oRow.Selected = True
             Else

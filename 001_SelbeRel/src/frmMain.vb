@@ -361,11 +361,11 @@ Partial Public Class frmMain
     ''' triggers the creation of the Windows routine call monitor file every IntervalInMinutes minutes
     ''' </summary>
     Private Sub CreateRoutineCallFile()
-        Static sngLastTc As Long = 0                                ' first call = write file immediately
+        Static i64LastTc As Long = 0                                ' first call = write file immediately
         Static iLastInterval As Integer = 0
         Dim iIntervalInMinutes As Integer = MellaVik.MellaVik.MideVia_String2Int32(frmConfig.tbRoutineCallIntervalMin.Text)
         Dim iIntervalInSeconds = iIntervalInMinutes * 60
-        If iLastInterval <> iIntervalInSeconds OrElse Now.Ticks >= sngLastTc + (10000000L * iIntervalInSeconds) Then
+        If iLastInterval <> iIntervalInSeconds OrElse Now.Ticks >= i64LastTc + (10000000L * iIntervalInSeconds) Then
             iLastInterval = iIntervalInSeconds
             If Len(MellaVik.MellaVik.MideVia_CreateRoutineCallFile(frmConfig.tbTargetDirForStatusMsgFiles.Text, _
                     "RoutineCall BelriTec Server at '" & System.Environment.MachineName & "'", iIntervalInSeconds)) Then
@@ -373,7 +373,7 @@ Partial Public Class frmMain
             Else
                 '  error
             End If
-            sngLastTc = Now.Ticks
+            i64LastTc = Now.Ticks
         End If
     End Sub
 
