@@ -365,7 +365,7 @@ Partial Public Class frmMain
         Static iLastInterval As Integer = 0
         Dim iIntervalInMinutes As Integer = MellaVik.MellaVik.MideVia_String2Int32(frmConfig.tbRoutineCallIntervalMin.Text)
         Dim iIntervalInSeconds = iIntervalInMinutes * 60
-        If iLastInterval <> iIntervalInSeconds OrElse Now.Ticks >= i64LastTc + (10000000L * iIntervalInSeconds) Then
+        If iLastInterval <> iIntervalInSeconds OrElse Now.Ticks >= i64LastTc + (TimeSpan.TicksPerSecond * iIntervalInSeconds) Then
             iLastInterval = iIntervalInSeconds
             If Len(MellaVik.MellaVik.MideVia_CreateRoutineCallFile(frmConfig.tbTargetDirForStatusMsgFiles.Text, _
                     "RoutineCall BelriTec Server at '" & System.Environment.MachineName & "'", iIntervalInSeconds)) Then
