@@ -5,7 +5,7 @@ Imports AccLicAndUsrMgr.AccLicAndUsrMgr
 Imports System.Net
 
 ''' <summary>
-''' Implementation for Rcp-Protocol on server side (see also cRcpClCtrlRemoteTcp on client side)
+''' Implementation for Rcp-Protocol on server side (see also cRcpClntCtrl on client side)
 ''' </summary>
 Public Class cRcpSvrCtrl
     Inherits cRcpSvrNplBase

@@ -5,7 +5,7 @@ Public Class cSrcNet
     Inherits cRcpBase
 #Region "DeveloperNotes"
     '---------------------------------------------------------------------------------------------------------------
-    '- frmSrcNet.vb - Visual Basic Class Module
+    '- cSrcNet.vb - Visual Basic Class Module
     '---------------------------------------------------------------------------------------------------------------
     '- the SourceNET connector listens on a defined port
     '- in case of an accepted connect request, this class is used for the provider/emitter side of a data connection
