@@ -241,7 +241,7 @@ Public Class cRcpClntData
 
     Private Sub ErrorHandler(sModule As String, sMsg As String)
         If Len(sModule) Then sModule = sModule & ": "
-        LogMgr.LogMsg(Me, Me.InstanceName & " with protocol " & Me.p_sRcpName & " connected to " & Me.RemoteRcpEndpointDescription & " receives TcpError: Status=" & GetStatus(-1) & ", Msg=" & sModule & sMsg, 3)
+        LogMgr.LogMsg(Me, Me.InstanceName & " with protocol " & Me.p_sRcpName & " connected to " & Me.RemoteRcpEndpointDescription & " receives TcpError: Status=" & GetStatus(-1) & ", Msg=" & sModule & sMsg, LOGLEVEL.ERR03)
         MideVia_Msg(Me, MSGLEVEL.MSGLEV_3_SYSTEM, "Protokoll-Modul " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrREMOTE_TCP_RCP", MSG_ACCEPTSTAT.MSGACCEPT_AUTO, True, True)
     End Sub
 End Class
