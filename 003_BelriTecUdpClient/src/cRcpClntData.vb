@@ -247,7 +247,7 @@ Public Class cRcpClntData
         If Len(sModule) Then sModule &= ": "
 
         'errorlogging:
-        MellaVik.MellaVik.LogMgr.LogMsg(Me, InstanceName & " with protocol " & p_sRcpName & " connected to " & RemoteRcpEndpointDescription & " receives TcpError: Status=" & GetStatus(-1) & ", Msg=" & sModule & sMsg, 3)
+        MellaVik.MellaVik.LogMgr.LogMsg(Me, InstanceName & " with protocol " & p_sRcpName & " connected to " & RemoteRcpEndpointDescription & " receives TcpError: Status=" & GetStatus(-1) & ", Msg=" & sModule & sMsg, MellaVik.MellaVik.LOGLEVEL.ERR03)
 
         Call MellaVik.MellaVik.MideVia_Msg(Me, MellaVik.MellaVik.MSGLEVEL.eLowError, "Protokoll-Modul " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrREMOTE_TCP_RCP", MellaVik.MellaVik.MSG_ACCEPTSTAT.eRedOkButton, True, True)
     End Sub

@@ -51,7 +51,7 @@ Public Class frmConfigClientBase
         If MideVia_AppStatus <> APPSTATUS.RUN Then Exit Sub
 
         If Cfg IsNot Nothing Then Cfg.ChangeParam("AutoReconnect", chbAutoReconnect.Checked.ToString(), False)
-        LogMgr.LogMsg(Me, "CheckAutoReconnect by AutoReconnect.CheckedChanged...", 1)
+        LogMgr.LogMsg(Me, "CheckAutoReconnect by AutoReconnect.CheckedChanged...", MellaVik.ctlLog.LOGLEVEL.LOGlevInfo)
         frmMain.CheckAutoReconnect()
     End Sub
 
