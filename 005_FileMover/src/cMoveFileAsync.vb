@@ -95,7 +95,7 @@ Public Class cMoveFileAsync
 				' A failed destination still counts down the pending copies.
 				m_iCpyTasks -= 1
 				m_sError = sErrMsg & "@" & m_TaskStatus.ToString & " after " & m_sLastMpfCmd
-				MellaVik.LogMgr.LogMsg(Me, "Error " & lEno & " in MpfaCopy(" & sFilePathSrc & " -> " & sFilePathDst & ") = " & m_sError, 2)
+				MellaVik.LogMgr.LogMsg(Me, "Error " & lEno & " in MpfaCopy(" & sFilePathSrc & " -> " & sFilePathDst & ") = " & m_sError, MellaVik.LOGLEVEL.ERR02)
 				m_TaskStatus = eTaskStatus.TS_Error
 				m_bStatusChanged = True
 			End If
@@ -112,7 +112,7 @@ Public Class cMoveFileAsync
 				m_bStatusChanged = True
 			Else
 				m_sError = sErrMsg & "@" & m_TaskStatus.ToString & " after " & m_sLastMpfCmd
-				MellaVik.LogMgr.LogMsg(Me, "Error " & lEno & " in MpfaDelete(" & sFilePath & ") = " & m_sError, 2)
+				MellaVik.LogMgr.LogMsg(Me, "Error " & lEno & " in MpfaDelete(" & sFilePath & ") = " & m_sError, MellaVik.LOGLEVEL.ERR02)
 				m_TaskStatus = eTaskStatus.TS_Error
 				m_bStatusChanged = True
 			End If

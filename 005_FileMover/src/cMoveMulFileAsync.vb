@@ -52,7 +52,7 @@ Public Class cMoveMulFileAsync
 		Exit Sub
 
 ErrorHandler:
-		MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_DoWork: " & Err.Description, 3)
+		MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_DoWork: " & Err.Description, MellaVik.LOGLEVEL.ERR03)
 		Resume Next
 	End Sub
 
@@ -61,12 +61,12 @@ ErrorHandler:
 
 			Dim oFileMove As cFileMove = TryCast(e.UserState, cFileMove)
 			If oFileMove Is Nothing Then
-				MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_ProgressChanged: e.UserState as cFileMove is nothing", 3)
+				MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_ProgressChanged: e.UserState as cFileMove is nothing", MellaVik.LOGLEVEL.ERR03)
 			Else
 				If Len(oFileMove.SrcPath) = 0 Then
-					MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_ProgressChanged: o.SrcPath is empty", 3)
+					MellaVik.LogMgr.LogMsg(Me, "cMoveMulFileAsync.m_bgw_ProgressChanged: o.SrcPath is empty", MellaVik.LOGLEVEL.ERR03)
 				Else
-					MellaVik.LogMgr.LogMsg(Me, "MoveFileAsync(" & oFileMove.SrcPath & ", " & oFileMove.DstPath & ") by cMoveMulFileAsync(" & m_sSrcPathes & ", " & m_sDstPathes & ").m_bgw.ProgressChanged", 1)
+					MellaVik.LogMgr.LogMsg(Me, "MoveFileAsync(" & oFileMove.SrcPath & ", " & oFileMove.DstPath & ") by cMoveMulFileAsync(" & m_sSrcPathes & ", " & m_sDstPathes & ").m_bgw.ProgressChanged", MellaVik.ctlLog.LOGLEVEL.LOGlevInfo)
 					' The move starts in the constructor, so the reference is not kept.
 					Dim oMoveFileAsync As New cMoveFileAsync(oFileMove.SrcPath, oFileMove.DstPath)
 				End If
