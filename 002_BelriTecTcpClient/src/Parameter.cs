@@ -43,9 +43,7 @@ namespace BelriTecTcp_Client
 
             catch (Exception error)
             {
-                ProjectData.SetProjectError(error);
                 MideVia_Msg(null, MSGLEVEL.msgCRIT, "AccVmsGlobal", "MoveFile(" + sSrcPath + ", " + sDstPath + ") results in " + error.ToString());
-                ProjectData.ClearProjectError();
             }
         }
         

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using TelveRen;
 using MellaVik;
@@ -17,8 +16,6 @@ namespace BelriTecTcp_Client
     {
         public delegate void evDataConnectionCountChangedEventHandler(cForwardJobClient sender, int iCnt);
 
-        private evDataConnectionCountChangedEventHandler evDataConnectionCountChangedEvent;
-
         private readonly int m_iServerPort;
 
         private readonly int m_iTargetPort;
@@ -31,37 +28,7 @@ namespace BelriTecTcp_Client
 
         private readonly List<cRcpClntData> m_loRcpClntData;
 
-        public event evDataConnectionCountChangedEventHandler evDataConnectionCountChanged
-        {
-            // The compare-exchange loop retries until no other thread has replaced the delegate
-            // between the read and the write, so concurrent subscribers are never lost.
-            [MethodImpl(MethodImplOptions.Synchronized)]
-            add
-            {
-                evDataConnectionCountChangedEventHandler handler = evDataConnectionCountChangedEvent;
-                evDataConnectionCountChangedEventHandler handler2;
-                do
-                {
-                    handler2 = handler;
-                    evDataConnectionCountChangedEventHandler value2 = (evDataConnectionCountChangedEventHandler)Delegate.Combine(handler2, value);
-                    handler = System.Threading.Interlocked.CompareExchange(ref evDataConnectionCountChangedEvent, value2, handler2);
-                }
-                while (handler != handler2);
-            }
-            [MethodImpl(MethodImplOptions.Synchronized)]
-            remove
-            {
-                evDataConnectionCountChangedEventHandler handler = evDataConnectionCountChangedEvent;
-                evDataConnectionCountChangedEventHandler handler2;
-                do
-                {
-                    handler2 = handler;
-                    evDataConnectionCountChangedEventHandler value2 = (evDataConnectionCountChangedEventHandler)Delegate.Remove(handler2, value);
-                    handler = System.Threading.Interlocked.CompareExchange(ref evDataConnectionCountChangedEvent, value2, handler2);
-                }
-                while (handler != handler2);
-            }
-        }
+        public event evDataConnectionCountChangedEventHandler evDataConnectionCountChanged;
 
         public int ServerPort => m_iServerPort;
 
@@ -99,11 +66,7 @@ namespace BelriTecTcp_Client
             m_loRcpClntData.Add(oRcpClntData);
             if (m_oDataLogger is not null)
                 m_oDataLogger.DataConnectionEstablished(oRcpClntData);
-            // Copies the handler to a local so an unsubscribe on another thread cannot null it
-            // between the check and the call.
-            evDataConnectionCountChangedEventHandler evDataConnectionCountChangedEvent = this.evDataConnectionCountChangedEvent;
-            if (evDataConnectionCountChangedEvent is not null)
-                evDataConnectionCountChangedEvent(this, m_loRcpClntData.Count);
+            evDataConnectionCountChanged?.Invoke(this, m_loRcpClntData.Count);
         }
 
         private void AesDecoderStatusHandler(cRcpClntData sender, int iTcpIdx, int iAesPacketsDecoded, int iAesBytesDecoded, int iAesBytesWaiting, int iAesNextPacketLength)
@@ -153,9 +116,7 @@ namespace BelriTecTcp_Client
             // Removing a connection that is not in the list leaves the list unchanged, but the
             // current count is still reported.
             m_loRcpClntData.Remove(sender);
-            evDataConnectionCountChangedEventHandler evDataConnectionCountChangedEvent = this.evDataConnectionCountChangedEvent;
-            if (evDataConnectionCountChangedEvent is not null)
-                evDataConnectionCountChangedEvent(this, m_loRcpClntData.Count);
+            evDataConnectionCountChanged?.Invoke(this, m_loRcpClntData.Count);
         }
     }
 }
